@@ -1,0 +1,155 @@
+' Test helpers: a signed-in browser that posts the pages back as a browser would, and the test
+' data of a year, written through the site's own SQL Server stand-in.
+Imports System.Net
+Imports System.Web
+
+''' <summary>A page as the site served it, with the values its form would post.</summary>
+Public Class WebPage
+    Public ReadOnly Html As String
+    Public ReadOnly Url As String
+    Public ReadOnly Fields As New Dictionary(Of String, String)
+    Private ReadOnly _buttons As New Dictionary(Of String, String)
+    Private ReadOnly _browser As Browser
+
+    Public Sub New(ByVal parBrowser As Browser, ByVal parUrl As String, ByVal parHtml As String)
+        _browser = parBrowser : Url = parUrl : Html = parHtml
+        For Each m As Match In Regex.Matches(Html, "<(select)\b([^>]*)>([\s\S]*?)</select>|<(input)\b([^>]*)>")
+            Dim attrs As Dictionary(Of String, String) = Attributes(m.Groups(2).Value & m.Groups(5).Value)
+            If Not attrs.ContainsKey("name") OrElse attrs.ContainsKey("disabled") Then Continue For
+            Dim strType As String = If(attrs.ContainsKey("type"), attrs("type"), "")
+            If m.Groups(1).Value = "select" Then
+                Dim opts = Regex.Matches(m.Groups(3).Value, "<option([^>]*)>").Cast(Of Match).Select(Function(o) Attributes(o.Groups(1).Value)).ToList
+                Dim sel = If(opts.FirstOrDefault(Function(o) o.ContainsKey("selected")), opts.FirstOrDefault)
+                If sel IsNot Nothing Then Fields(attrs("name")) = sel("value")
+            ElseIf strType = "checkbox" Then
+                If attrs.ContainsKey("checked") Then Fields(attrs("name")) = "on"
+            ElseIf strType = "submit" Then
+                _buttons(attrs("name")) = attrs("value")
+            ElseIf strType <> "button" Then
+                Fields(attrs("name")) = If(attrs.ContainsKey("value"), attrs("value"), "")
+            End If
+        Next
+    End Sub
+
+    Private Shared Function Attributes(ByVal parText As String) As Dictionary(Of String, String)
+        Return Regex.Matches(parText, "([\w:-]+)=""([^""]*)""").Cast(Of Match).ToDictionary(Function(a) a.Groups(1).Value.ToLower, Function(a) HttpUtility.HtmlDecode(a.Groups(2).Value))
+    End Function
+
+    ''' <summary>Posts the form back: a button's name, or an event target, and values changed (name, value in turn; Nothing unchecks).</summary>
+    Public Function Post(ByVal parTarget As String, ByVal ParamArray parValues() As String) As WebPage
+        Dim objForm As New Dictionary(Of String, String)(Fields)
+        For i As Integer = 0 To UBound(parValues) Step 2
+            If parValues(i + 1) Is Nothing Then objForm.Remove(parValues(i)) Else objForm(parValues(i)) = parValues(i + 1)
+        Next
+        If _buttons.ContainsKey(parTarget) Then
+            objForm(parTarget) = _buttons(parTarget)
+        Else
+            objForm("__EVENTTARGET") = parTarget
+            objForm("__EVENTARGUMENT") = ""
+        End If
+        Return _browser.Send(Url, objForm)
+    End Function
+
+    ''' <summary>The text of the element with the id.</summary>
+    Public Function Text(ByVal parID As String) As String
+        Return HttpUtility.HtmlDecode(Regex.Match(Html, "id=""" & parID & """[^>]*>([^<]*)<").Groups(1).Value).Trim
+    End Function
+
+    Public Function Value(ByVal parName As String) As String
+        Return If(Fields.ContainsKey(parName), Fields(parName), Nothing)
+    End Function
+
+    ''' <summary>The values of a dropdown's options.</summary>
+    Public Function Options(ByVal parID As String) As List(Of String)
+        Dim strSelect As String = Regex.Match(Html, "<select[^>]*id=""" & parID & """[^>]*>([\s\S]*?)</select>").Groups(1).Value
+        Return Regex.Matches(strSelect, "value=""([^""]*)""").Cast(Of Match).Select(Function(o) HttpUtility.HtmlDecode(o.Groups(1).Value)).ToList
+    End Function
+
+    ''' <summary>The word numbers of the grid's rows, in order.</summary>
+    Public Function GridWordNums() As List(Of String)
+        Return Regex.Matches(Html, "id=""DataGrid1_ctl\d+_LBdgAcmWordNum_\d+"">([^<]*)<").Cast(Of Match).Select(Function(o) o.Groups(1).Value).ToList
+    End Function
+
+    ''' <summary>The event target of a link whose text is given (grid's select, page and sort links).</summary>
+    Public Function LinkTarget(ByVal parText As String, Optional ByVal parIndex As Integer = 0) As String
+        Return Regex.Matches(Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">" & Regex.Escape(parText) & "</a>")(parIndex).Groups(1).Value
+    End Function
+
+    ''' <summary>The messages the page shows in alerts.</summary>
+    Public Function Alerts() As List(Of String)
+        Return Regex.Matches(Html, "alert\('((?:[^'\\]|\\.)*)'\)").Cast(Of Match).Select(Function(o) Regex.Unescape(o.Groups(1).Value)).ToList
+    End Function
+
+    Public Function IsEnabled(ByVal parID As String) As Boolean
+        Return Not Regex.IsMatch(Html, "<input[^>]*id=""" & parID & """[^>]*disabled=|<input[^>]*disabled=""disabled""[^>]*id=""" & parID & """")
+    End Function
+End Class
+
+''' <summary>A browser signed in to the site at ACTMIXPAY_URL (by default the start command's address).</summary>
+Public Class Browser
+    Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("ACTMIXPAY_URL"), "http://127.0.0.1:18080/")
+    Private ReadOnly _cookies As New CookieContainer
+
+    Public Shared Function SignIn(ByVal parYear As Integer, Optional ByVal parUnitNo As String = Nothing, Optional ByVal parLevel As Integer = 1,
+                                  Optional ByVal parUser As String = "u1", Optional ByVal parTeam As String = "T1") As Browser
+        Dim objBrowser As New Browser
+        objBrowser.Send("SignIn.axd", New Dictionary(Of String, String) From {{"default_UserSysNo", parYear}, {"Default_UserName", parUser},
+            {"Login_UserName", "測試員"}, {"default_UnitNo", If(parUnitNo, "D" & parYear & "1")}, {"Default_TeamNo", parTeam},
+            {"default_Level", parLevel}, {"Default_Year", parYear}, {"Default_Month", 12}})
+        Return objBrowser
+    End Function
+
+    Public Function GetPage(ByVal parPath As String) As WebPage
+        Return Send(parPath, Nothing)
+    End Function
+
+    Public Function Send(ByVal parPath As String, ByVal parForm As Dictionary(Of String, String)) As WebPage
+        Dim objRequest As HttpWebRequest = WebRequest.Create(New Uri(New Uri(BaseUrl), parPath))
+        objRequest.CookieContainer = _cookies
+        objRequest.Timeout = 300000
+        objRequest.AllowAutoRedirect = Not parPath.StartsWith("SignIn")
+        If parForm IsNot Nothing Then
+            Dim bytBody() As Byte = Text.Encoding.UTF8.GetBytes(String.Join("&", parForm.Select(Function(kv) HttpUtility.UrlEncode(kv.Key) & "=" & HttpUtility.UrlEncode(kv.Value))))
+            objRequest.Method = "POST"
+            objRequest.ContentType = "application/x-www-form-urlencoded"
+            Using objStream = objRequest.GetRequestStream()
+                objStream.Write(bytBody, 0, bytBody.Length)
+            End Using
+        End If
+        Using objResponse As HttpWebResponse = objRequest.GetResponse(), objReader As New IO.StreamReader(objResponse.GetResponseStream(), Text.Encoding.UTF8)
+            Return New WebPage(Me, objResponse.ResponseUri.ToString, objReader.ReadToEnd)
+        End Using
+    End Function
+End Class
+
+''' <summary>The site's database, through the SQL Server stand-in.</summary>
+Public Module Db
+    Public ReadOnly ConnectionString As String = If(Environment.GetEnvironmentVariable("ACTMIXPAY_DB"),
+        "Data Source=127.0.0.1,14330;Initial Catalog=budget;User ID=sa;Password=standin;Encrypt=False")
+
+    Public Function GetDT(ByVal parSql As String) As DataTable
+        Using cn As New SqlConnection(ConnectionString), da As New SqlDataAdapter(parSql, cn)
+            Dim dt As New DataTable
+            da.Fill(dt)
+            Return dt
+        End Using
+    End Function
+
+    Public Function Value(ByVal parSql As String) As String
+        Dim dt As DataTable = GetDT(parSql)
+        Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0)(0) & "")
+    End Function
+
+    Public Sub Exec(ByVal parSql As String)
+        Using cn As New SqlConnection(ConnectionString), cm As New SqlCommand(parSql, cn)
+            cn.Open()
+            cm.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>Writes tests/seed.sql for the ROC year, after removing what an earlier run left of it.</summary>
+    Public Sub Seed(ByVal parYear As Integer)
+        Dim strSql As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed.sql"))
+        Exec(strSql.Replace("{Y}", parYear).Replace("{C}", parYear + 1911))
+    End Sub
+End Module
