@@ -23,14 +23,19 @@ dotnet build stubs/SqlServerStandIn/SqlServerStandIn.vbproj -c Release -nologo -
 if [ ! -d "$RUN/pgdata" ]; then as_pg "$PGBIN/initdb" -D "$RUN/pgdata" --auth=trust -U postgres -E UTF8 >/dev/null; fi
 as_pg "$PGBIN/pg_ctl" -D "$RUN/pgdata" status >/dev/null 2>&1 ||
   as_pg "$PGBIN/pg_ctl" -D "$RUN/pgdata" -l "$RUN/pg.log" -w -o "-p $PG_PORT -k $RUN -c listen_addresses=127.0.0.1" start >/dev/null
-PSQL=(psql -h 127.0.0.1 -p $PG_PORT -U postgres -v ON_ERROR_STOP=1 -q)
+PSQL=(env PGOPTIONS=--client-min-messages=warning psql -h 127.0.0.1 -p $PG_PORT -U postgres -v ON_ERROR_STOP=1 -q)
 "${PSQL[@]}" -d postgres -tc "SELECT 1 FROM pg_database WHERE datname = 'budget'" | grep -q 1 || "${PSQL[@]}" -d postgres -c "CREATE DATABASE budget"
 "${PSQL[@]}" -d budget -f stubs/SqlServerStandIn/setup.sql -f db/schema.sql
 
 nohup dotnet stubs/SqlServerStandIn/bin/Release/net10.0/SqlServerStandIn.dll $TDS_PORT \
   "Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Database=budget" >"$RUN/standin.log" 2>&1 &
 echo $! >"$RUN/standin.pid"
-nohup fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tcp:127.0.0.1:$FCGI_PORT >"$RUN/fcgi.log" 2>&1 &
+# The same site under /acc with SentVisaDataToAccSys=1 and CheckOverBudgetMonth=1, for the rules
+# those settings switch on.
+rm -rf "$RUN/acc" && mkdir "$RUN/acc"
+for f in "$ROOT"/src/*; do [ "${f##*/}" = Web.config ] || ln -s "$f" "$RUN/acc/"; done
+sed 's/\(SentVisaDataToAccSys\|CheckOverBudgetMonth\)" value="0"/\1" value="1"/' src/Web.config >"$RUN/acc/Web.config"
+nohup fastcgi-mono-server4 /applications=/:"$ROOT/src",/acc:"$RUN/acc" /socket=tcp:127.0.0.1:$FCGI_PORT >"$RUN/fcgi.log" 2>&1 &
 echo $! >"$RUN/fcgi.pid"
 cat >"$RUN/nginx.conf" <<CONF
 pid $RUN/nginx.pid;
@@ -59,4 +64,5 @@ wait_port $WEB_PORT
 curl -sf -o /dev/null --max-time 300 "http://127.0.0.1:$WEB_PORT/SignIn.axd"
 echo "Sign in:        http://127.0.0.1:$WEB_PORT/SignIn.axd"
 echo "Payment page:   http://127.0.0.1:$WEB_PORT/FrmTrlPayForeignV1.aspx?mod=2&acmkidnum=A&acmActKind=1   (mod 1, 2, 3 or 5; acmActKind=1 is travel)"
+echo "The same with SentVisaDataToAccSys=1 and CheckOverBudgetMonth=1: http://127.0.0.1:$WEB_PORT/acc/..."
 echo "Search dialogs: http://127.0.0.1:$WEB_PORT/FrmSearch.aspx?mod=2   http://127.0.0.1:$WEB_PORT/FrmSearchPay.aspx?mod=2"

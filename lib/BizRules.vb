@@ -60,7 +60,7 @@ Namespace BL.ActBudgetCheck.Biz
                 Dim decBgt As Decimal = If(dt.Rows.Count = 0, 0D, Val(dt.Rows(0)("bgtMoney") & ""))
                 Dim decPay As Decimal = If(dt.Rows.Count = 0, 0D, Val(dt.Rows(0)("payMoney") & ""))
                 If decPay > decBgt Then
-                    Throw New Exception("經費明細 " & dr("acvNo") & If(bolMonth, " 的 " & intMonth & " 月", "") & "支付金額 " & decPay &
+                    Throw New Exception("經費明細 " & dr("acvNo") & If(bolMonth, " 的 " & intMonth & " 月", "") & " 支付金額 " & decPay &
                                         " 超過可支用額度 " & decBgt & "，無法存檔。")
                 End If
             Next

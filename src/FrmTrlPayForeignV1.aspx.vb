@@ -1523,8 +1523,8 @@ Public Class FrmTrlPayForeignV1
                 End If
             Else
                 strPassDate = ""
-                If CBAcpUnitPassFlag.ToolTip.IndexOf("｜") > 0 Then
-                    Dim strTpFlagDtm As String = CBAcpUnitPassFlag.ToolTip.Split("｜")(0)
+                If CBAcpUnitPassFlag.ToolTip.IndexOf("│") > 0 Then
+                    Dim strTpFlagDtm As String = CBAcpUnitPassFlag.ToolTip.Split("│")(0)
                     If Right(strTpFlagDtm, 4) = "-(代)" Then
                         CBAcpUnitPassFlag.Checked = False
                         Me.CBAcpUnitPassFlag.ToolTip = ""
@@ -1542,8 +1542,8 @@ Public Class FrmTrlPayForeignV1
 
             Call DB.ActMixPay.DAT.ActMixPayFun.UpdateAccPassFlag(MySessionTools.SessionManager.Default_Year, intAcmNo, intAcmNo1, MySessionTools.SessionManager.Default_Year, objUCAcpPayNoPrv.acpPayNoPrv, IIf(CBAccPassFlag.Checked, "1", "0"), strPassDate, MySessionTools.SessionManager.Login_UserName, strModifyDTime)
 
-            If Me.CBAcpUnitPassFlag.ToolTip.Replace("｜", "") = "" Then
-                Call DB.BaseSql.DAT.BasePayMDL.UpdateAcpUnitPassFlag("actPay", intDefYear, intAcmNo, IIf(CBAcpUnitPassFlag.Checked, "1", "0"), strPassDate, MySessionTools.SessionManager.Login_UserName & "-(代)", -1, intAcmNo1, -1, intDefYear, objUCAcpPayNoPrv.acpPayNoPrv, -1, Nothing, parSqlCn, parSqlCm, parSqlTrans)
+            If Me.CBAcpUnitPassFlag.ToolTip.Replace("│", "") = "" Then
+                Call DB.BaseSql.DAT.BasePayMDL.UpdateAcpUnitPassFlag("actPay", intDefYear, intAcmNo, IIf(CBAcpUnitPassFlag.Checked, "1", "0"), strPassDate, MySessionTools.SessionManager.Login_UserName & "-(代)", -1, intAcmNo1, -1, intDefYear, objUCAcpPayNoPrv.acpPayNo, -1, Nothing, parSqlCn, parSqlCm, parSqlTrans)
             End If
 
             '更新經費流程最後審核旗號以及DocCountA ----------------------------------------------------------

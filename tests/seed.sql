@@ -1,5 +1,6 @@
--- Test data of one year: {Y} is the ROC year, {C} the calendar one. Departments, plans and items
--- are valid in that year only, so each test's year sees its own lists.
+-- Test data of one past year, after what an earlier run left of it: {Y} is the ROC year, {C} the
+-- calendar one. Departments are valid from that year on (one only for its January), plans and
+-- expense items in that year only.
 DELETE FROM sysDep WHERE depNo LIKE 'D{Y}_';
 DELETE FROM codPayFactory WHERE cpfNo = 'F{Y}';
 DELETE FROM sysUserBgtUnit WHERE usrNo = {Y};
@@ -19,7 +20,7 @@ DELETE FROM actPayDtlTrl WHERE acmYear = {Y};
 DELETE FROM relActTrlData WHERE acmYear = {Y};
 DELETE FROM cashPay WHERE acpPayYear = {Y};
 DELETE FROM accVisaData WHERE acmYear = {Y};
-INSERT INTO sysDep VALUES ('D{Y}1', '總務處{Y}', '{C}-01-01', '{C}-12-31'), ('D{Y}2', '人事室{Y}', '{C}-01-01', '{C}-12-31'),
+INSERT INTO sysDep VALUES ('D{Y}1', '總務處{Y}', '{C}-01-01', NULL), ('D{Y}2', '人事室{Y}', '{C}-01-01', NULL),
   ('D{Y}9', '已裁撤{Y}', '{C}-01-01', '{C}-01-31');
 INSERT INTO accKind SELECT 'K1', '經常門' WHERE NOT EXISTS (SELECT 1 FROM accKind WHERE akdNo = 'K1');
 INSERT INTO bgtSource VALUES ({Y}, 'D{Y}1'), ({Y}, 'D{Y}2');

@@ -55,8 +55,25 @@ Public Class WebPage
         Return HttpUtility.HtmlDecode(Regex.Match(Html, "id=""" & parID & """[^>]*>([^<]*)<").Groups(1).Value).Trim
     End Function
 
+    ''' <summary>The value the form posts under the name; Nothing where it posts none.</summary>
     Public Function Value(ByVal parName As String) As String
         Return If(Fields.ContainsKey(parName), Fields(parName), Nothing)
+    End Function
+
+    ''' <summary>The attributes of the input with the name, disabled or not; Nothing where there is none.</summary>
+    Public Function Input(ByVal parName As String) As Dictionary(Of String, String)
+        Dim m As Match = Regex.Match(Html, "<input\b[^>]*name=""" & Regex.Escape(parName) & """[^>]*>")
+        Return If(m.Success, Attributes(m.Value), Nothing)
+    End Function
+
+    ''' <summary>The value an input shows, disabled or not.</summary>
+    Public Function Shown(ByVal parName As String) As String
+        Dim attrs As Dictionary(Of String, String) = Input(parName)
+        Return If(attrs IsNot Nothing AndAlso attrs.ContainsKey("value"), attrs("value"), "")
+    End Function
+
+    Public Function IsEnabled(ByVal parName As String) As Boolean
+        Return Not Input(parName).ContainsKey("disabled")
     End Function
 
     ''' <summary>The values of a dropdown's options.</summary>
@@ -70,9 +87,14 @@ Public Class WebPage
         Return Regex.Matches(Html, "id=""DataGrid1_ctl\d+_LBdgAcmWordNum_\d+"">([^<]*)<").Cast(Of Match).Select(Function(o) o.Groups(1).Value).ToList
     End Function
 
-    ''' <summary>The event target of a link whose text is given (grid's select, page and sort links).</summary>
-    Public Function LinkTarget(ByVal parText As String, Optional ByVal parIndex As Integer = 0) As String
-        Return Regex.Matches(Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">" & Regex.Escape(parText) & "</a>")(parIndex).Groups(1).Value
+    ''' <summary>Selects the grid's row (from 0) on the page shown.</summary>
+    Public Function SelectRow(ByVal parRow As Integer) As WebPage
+        Return Post("DataGrid1$ctl" & (parRow + 2).ToString("00") & "$ctl00")
+    End Function
+
+    ''' <summary>The event target of the link with the text (the grid's page and sort links).</summary>
+    Public Function LinkTarget(ByVal parText As String) As String
+        Return Regex.Match(Html, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">" & Regex.Escape(parText) & "</a>").Groups(1).Value
     End Function
 
     ''' <summary>The messages the page shows in alerts.</summary>
@@ -80,9 +102,12 @@ Public Class WebPage
         Return Regex.Matches(Html, "alert\('((?:[^'\\]|\\.)*)'\)").Cast(Of Match).Select(Function(o) Regex.Unescape(o.Groups(1).Value)).ToList
     End Function
 
-    Public Function IsEnabled(ByVal parID As String) As Boolean
-        Return Not Regex.IsMatch(Html, "<input[^>]*id=""" & parID & """[^>]*disabled=|<input[^>]*disabled=""disabled""[^>]*id=""" & parID & """")
-    End Function
+    ''' <summary>The enabled submit buttons.</summary>
+    Public ReadOnly Property Buttons As ICollection(Of String)
+        Get
+            Return _buttons.Keys
+        End Get
+    End Property
 End Class
 
 ''' <summary>A browser signed in to the site at ACTMIXPAY_URL (by default the start command's address).</summary>
