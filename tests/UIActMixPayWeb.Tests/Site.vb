@@ -114,25 +114,27 @@ End Class
 Public Class Browser
     Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("ACTMIXPAY_URL"), "http://127.0.0.1:18080/")
     Private ReadOnly _cookies As New CookieContainer
+    Private _app As String
 
+    ''' <summary>Signs in as a user of the year (by default of its first unit); parApp "acc/" is the site with the old-accounting and by-month settings.</summary>
     Public Shared Function SignIn(ByVal parYear As Integer, Optional ByVal parUnitNo As String = Nothing, Optional ByVal parLevel As Integer = 1,
-                                  Optional ByVal parUser As String = "u1", Optional ByVal parTeam As String = "T1") As Browser
-        Dim objBrowser As New Browser
-        objBrowser.Send("SignIn.axd", New Dictionary(Of String, String) From {{"default_UserSysNo", parYear}, {"Default_UserName", parUser},
+                                  Optional ByVal parUser As String = "u1", Optional ByVal parTeam As String = "T1", Optional ByVal parApp As String = "") As Browser
+        Dim objBrowser As New Browser With {._app = parApp}
+        objBrowser.Send(parApp & "SignIn.axd", New Dictionary(Of String, String) From {{"default_UserSysNo", parYear}, {"Default_UserName", parUser},
             {"Login_UserName", "測試員"}, {"default_UnitNo", If(parUnitNo, "D" & parYear & "1")}, {"Default_TeamNo", parTeam},
             {"default_Level", parLevel}, {"Default_Year", parYear}, {"Default_Month", 12}})
         Return objBrowser
     End Function
 
     Public Function GetPage(ByVal parPath As String) As WebPage
-        Return Send(parPath, Nothing)
+        Return Send(_app & parPath, Nothing)
     End Function
 
     Public Function Send(ByVal parPath As String, ByVal parForm As Dictionary(Of String, String)) As WebPage
         Dim objRequest As HttpWebRequest = WebRequest.Create(New Uri(New Uri(BaseUrl), parPath))
         objRequest.CookieContainer = _cookies
         objRequest.Timeout = 300000
-        objRequest.AllowAutoRedirect = Not parPath.StartsWith("SignIn")
+        objRequest.AllowAutoRedirect = Not parPath.EndsWith("SignIn.axd")
         If parForm IsNot Nothing Then
             Dim bytBody() As Byte = Text.Encoding.UTF8.GetBytes(String.Join("&", parForm.Select(Function(kv) HttpUtility.UrlEncode(kv.Key) & "=" & HttpUtility.UrlEncode(kv.Value))))
             objRequest.Method = "POST"
