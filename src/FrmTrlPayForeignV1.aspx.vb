@@ -128,6 +128,7 @@ Public Class FrmTrlPayForeignV1
             Call BindGrid1Data(parWhereTxt:=TBFindSql.Value)
             Me.PageAction = cePageAction.defPage
             Me.DataGrid1.DataBind()
+            bolReLoadAcpPayNoPrv = True
 
             If Me.DataGrid1.Items.Count > 0 Then
                 Call CheckGrid1IndexValide()

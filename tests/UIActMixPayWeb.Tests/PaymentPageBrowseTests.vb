@@ -76,6 +76,7 @@ Public Class PaymentPageBrowseTests
                                               " AND V.acmNo = M.acmNo AND V.codCodeVer = 69 AND V.oulOutlayCode = N'O3')")
         Assert.Equal({"M6903", "M6903"}, p.GridWordNums())
         Assert.Equal("M6903-2", p.Text("UCActWordNum1_LBAcmWordNum"))
+        Assert.Empty(p.Options("UCAcpPayNoPrv1_DDLAcpPayNoPrv"))
         p = p.Post("BtnSearch", "TBFindSql", " AND EXISTS (SELECT 1 FROM actPay P WHERE P.acmYear = M.acmYear AND P.acmNo = M.acmNo AND P.acpPayName LIKE N'%文具%')")
         Assert.Equal({"M6902"}, p.GridWordNums())
     End Sub
