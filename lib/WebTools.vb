@@ -6,13 +6,12 @@ Namespace ToolsFun
     Public Class WebDDListFun
         ''' <summary>
         ''' Fills the list from the table: the first column gives the values, the second the texts.
-        ''' A first text adds a first item (value parFirstValue); parKeepSelected selects the value
-        ''' chosen before again; parDistinct leaves out a value already in the list.
+        ''' A first text adds a first item (value parFirstValue); parDistinct leaves out a value
+        ''' already in the list. The callers pass parKeepSelected only as False.
         ''' </summary>
         Public Shared Sub SetItems(ByVal parDDL As ListControl, ByVal parDT As DataTable, Optional ByVal parFirstText As String = Nothing,
                                    Optional ByVal parFirstValue As String = "", Optional ByVal parKeepSelected As Boolean = False,
                                    Optional ByVal parDistinct As Boolean = True)
-            Dim strOldValue As String = parDDL.SelectedValue
             parDDL.Items.Clear()
             If parFirstText IsNot Nothing Then parDDL.Items.Add(New ListItem(parFirstText, parFirstValue & ""))
             Dim intText As Integer = Math.Min(1, parDT.Columns.Count - 1)
@@ -21,7 +20,6 @@ Namespace ToolsFun
                 If parDistinct AndAlso parDDL.Items.FindByValue(strValue) IsNot Nothing Then Continue For
                 parDDL.Items.Add(New ListItem(dr(intText) & "", strValue))
             Next
-            If parKeepSelected Then parDDL.SelectedIndex = FindIdx(parDDL.Items, strOldValue)
         End Sub
 
         Public Shared Function FindIdx(ByVal parItems As ListItemCollection, ByVal parValue As Object) As Integer

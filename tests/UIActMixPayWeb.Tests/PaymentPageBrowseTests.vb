@@ -150,6 +150,13 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
+    Public Sub SignIn_APageOpenedWithoutItShowsNoData()
+        Dim p As WebPage = New Browser().GetPage(Page & "2")
+        Assert.Contains("SignIn.axd?ReturnUrl=", p.Url)
+        Assert.Empty(p.GridWordNums())
+    End Sub
+
+    <Fact>
     Public Sub CashStatus_DisablesEditAndDeleteAboveLevel2OutsideModes2And3()
         Db.Seed(75)
         Assert.Equal({"BtnAdd", "BtnSearch"}, Browser.SignIn(75, parLevel:=3).GetPage(Page & "1&acmActKind=1").Buttons)
