@@ -13,6 +13,7 @@ as_pg() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi
 wait_port() { for _ in $(seq 120); do (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null && return 0; sleep 0.5; done; echo "nothing listens on $1" >&2; return 1; }
 
 mkdir -p "$RUN"
+chmod 755 "$RUN"
 [ "$(id -u)" = 0 ] && chown postgres "$RUN"
 for p in standin fcgi; do [ -f "$RUN/$p.pid" ] && kill "$(cat "$RUN/$p.pid")" 2>/dev/null || true; done
 [ -f "$RUN/nginx.pid" ] && nginx -c "$RUN/nginx.conf" -s stop 2>/dev/null || true

@@ -3,6 +3,7 @@
 -- expense items in that year only.
 DELETE FROM sysDep WHERE depNo LIKE 'D{Y}_';
 DELETE FROM codPayFactory WHERE cpfNo = 'F{Y}';
+DELETE FROM accKind WHERE akdNo = 'K{Y}';
 DELETE FROM sysUserBgtUnit WHERE usrNo = {Y};
 DELETE FROM depPlanOutlay WHERE depNo LIKE 'D{Y}_';
 DELETE FROM bgtSource WHERE bgtYear = {Y};
@@ -22,7 +23,7 @@ DELETE FROM cashPay WHERE acpPayYear = {Y};
 DELETE FROM accVisaData WHERE acmYear = {Y};
 INSERT INTO sysDep VALUES ('D{Y}1', '總務處{Y}', '{C}-01-01', NULL), ('D{Y}2', '人事室{Y}', '{C}-01-01', NULL),
   ('D{Y}9', '已裁撤{Y}', '{C}-01-01', '{C}-01-31');
-INSERT INTO accKind SELECT 'K1', '經常門' WHERE NOT EXISTS (SELECT 1 FROM accKind WHERE akdNo = 'K1');
+INSERT INTO accKind VALUES ('K{Y}', '經常門{Y}');
 INSERT INTO bgtSource VALUES ({Y}, 'D{Y}1'), ({Y}, 'D{Y}2');
 INSERT INTO bizUnit VALUES ({Y}, 'B1', '業務一'), ({Y}, 'B2', '業務二');
 INSERT INTO depPlan VALUES ({Y}, 'D{Y}1', 'P1', '計畫甲', '{C}-01-01', NULL), ({Y}, 'D{Y}1', 'P2', '計畫乙', '{C}-01-01', NULL),
@@ -33,12 +34,12 @@ INSERT INTO depPlanOutlay VALUES ('D{Y}1', 'P1', {Y}, 'O1', '國內旅費', '{C}
 -- 5 not approved by its unit, 6 handled by another user of another team.
 INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmDate, acmMonth, acmBgtUnitNo, acmWorkUnitNo, acmWorkUserNo, acmTeaCode,
   acmAccKind, acmBizNo, acmPayKind, acmKidNum, acmActKind, acmFormName, acmMemo, acmMoney, acmUnitPassFlag, acmProdVisaKind, acmEtcPayment) VALUES
-  ({Y}, 1, 'T{Y}01', '{C}-03-02', 3, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K1', 'B1', '1', 'A', '1', '差旅費', '出差台北', 10000, '1', '1', '0'),
-  ({Y}, 2, 'M{Y}02', '{C}-04-03', 4, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K1', 'B1', '1', 'A', '0', '混合', '採購文具', 5000, '1', '0', '1'),
-  ({Y}, 3, 'M{Y}03', '{C}-05-04', 5, 'D{Y}2', 'D{Y}2', 'u1', 'T1', 'K1', 'B2', '2', 'A', '0', '混合', '設備維修', 8000, '1', '0', '0'),
-  ({Y}, 4, 'M{Y}04', '{C}-05-05', 5, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K1', 'B1', '1', 'B', '0', '混合', '另一種類', 1000, '1', '0', '0'),
-  ({Y}, 5, 'M{Y}05', '{C}-06-06', 6, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K1', 'B1', '1', 'A', '0', '混合', '單位未審', 1000, '0', '0', '0'),
-  ({Y}, 6, 'M{Y}06', '{C}-07-07', 7, 'D{Y}2', 'D{Y}2', 'u2', 'T2', 'K1', 'B1', '1', 'A', '0', '其他表單', '他人承辦', 1000, '1', '0', '0');
+  ({Y}, 1, 'T{Y}01', '{C}-03-02', 3, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K{Y}', 'B1', '1', 'A', '1', '差旅費', '出差台北', 10000, '1', '1', '0'),
+  ({Y}, 2, 'M{Y}02', '{C}-04-03', 4, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K{Y}', 'B1', '1', 'A', '0', '混合', '採購文具', 5000, '1', '0', '1'),
+  ({Y}, 3, 'M{Y}03', '{C}-05-04', 5, 'D{Y}2', 'D{Y}2', 'u1', 'T1', 'K{Y}', 'B2', '2', 'A', '0', '混合', '設備維修', 8000, '1', '0', '0'),
+  ({Y}, 4, 'M{Y}04', '{C}-05-05', 5, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K{Y}', 'B1', '1', 'B', '0', '混合', '另一種類', 1000, '1', '0', '0'),
+  ({Y}, 5, 'M{Y}05', '{C}-06-06', 6, 'D{Y}1', 'D{Y}1', 'u1', 'T1', 'K{Y}', 'B1', '1', 'A', '0', '混合', '單位未審', 1000, '0', '0', '0'),
+  ({Y}, 6, 'M{Y}06', '{C}-07-07', 7, 'D{Y}2', 'D{Y}2', 'u2', 'T2', 'K{Y}', 'B1', '1', 'A', '0', '其他表單', '他人承辦', 1000, '1', '0', '0');
 INSERT INTO actMain1 VALUES ({Y}, 3, 1, '{C}-05-10', 'D{Y}2', 'u1', 3000), ({Y}, 3, 2, '{C}-05-11', 'D{Y}2', 'u1', 5000);
 INSERT INTO actMain1Ass VALUES ({Y}, 6, 0, 'D{Y}1', 'u3');
 INSERT INTO actVisa VALUES ({Y}, 1, 1, 'P1', {Y}, 'O1', '國內旅費', 6000, '車資', 'F01'), ({Y}, 1, 2, 'P2', {Y}, 'O2', '雜支', 4000, '雜費', 'F02'),

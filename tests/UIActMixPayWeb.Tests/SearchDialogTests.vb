@@ -9,7 +9,7 @@ Public Class SearchDialogTests
         Assert.Equal("", page.Options("DDLWorkDep")(0))
         Assert.Contains("D612", page.Options("DDLWorkDep"))
         Assert.DoesNotContain("D619", page.Options("DDLWorkDep"))
-        Assert.Contains("K1", page.Options("DDLAccKind"))
+        Assert.Contains("K61", page.Options("DDLAccKind"))
         Assert.Equal({"", "61:D611", "61:D612"}, page.Options("DDLBgtSource"))
         Assert.Equal({"", "B1", "B2"}, page.Options("DDLWorkUnit"))
         Assert.Equal({"", "P3", "P2", "P1"}, page.Options("DDLPlan"))
