@@ -1,6 +1,5 @@
 ' The larger program's database tools: connections and transactions handed down the save chains,
 ' and parameterized statements on them. The connection string is the "Default" one of Web.config.
-Imports System.Configuration
 
 Namespace MyDBTools
     Public Class DBSQLTool

@@ -1,7 +1,6 @@
 ' The larger program's page frame: the base page with its sign-in and session checks, the page
 ' action kept across postbacks, the menu parameters of the query string, and the base of the user
 ' controls that the page hands its keys to.
-Imports System.Web.Security
 
 Namespace MyCoreTools
 

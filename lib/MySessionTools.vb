@@ -1,5 +1,4 @@
 ' The signed-in user's values, kept in the session by the sign-in.
-Imports System.Web.SessionState
 
 Namespace MySessionTools
     Public Class SessionManager

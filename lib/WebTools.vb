@@ -1,6 +1,4 @@
 ' The larger program's small web tools: dropdown lists, messages, control values and conversions.
-Imports System.Runtime.CompilerServices
-Imports System.Web.UI.HtmlControls
 
 Namespace ToolsFun
     Public Class WebDDListFun

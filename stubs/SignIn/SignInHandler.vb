@@ -2,8 +2,6 @@
 ' the pages read from the session (user number, account and name, unit, team, level, ROC year and
 ' month), and sends the user on to the page that asked for the sign-in. Web.config serves it as
 ' SignIn.axd and names it the login page; it checks no password.
-Imports System.Web.Security
-Imports System.Web.SessionState
 
 Namespace SignInStub
     Public Class SignInHandler

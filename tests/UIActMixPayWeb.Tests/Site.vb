@@ -1,7 +1,5 @@
 ' Test helpers: a signed-in browser that posts the pages back as a browser would, and the test
 ' data of a year, written through the site's own SQL Server stand-in.
-Imports System.Net
-Imports System.Web
 
 ''' <summary>A page as the site served it, with the values its form would post.</summary>
 Public Class WebPage
