@@ -170,23 +170,27 @@ Namespace DB.CDCTrl.DAT
                 " ORDER BY acmNo1 DESC", Nothing,
                 "@unitNo", parUnitNo, "@userName", strUserName, "@acmYear", parAcmYear, "@acmWordNum", parAcmWordNum, "@acmNo1", parAcmNo1)
             If dt.Rows.Count = 0 Then Return "查無此動支編號：" & parAcmWordNum
-            Dim dr As DataRow = dt.Rows(0)
-            If parAcmKidNum & "" <> "" AndAlso Array.IndexOf(parAcmKidNum.Split(","c), dr("acmKidNum") & "") < 0 Then
-                Return "此動支編號不屬於本作業的種類。"
-            End If
-            If parMode = "2" AndAlso Not parShowNotUnitPassData AndAlso dr("acmUnitPassFlag") & "" <> "1" Then
-                Return "此動支編號的單位尚未審核。"
-            End If
-            If parHisListFlag = "2" AndAlso dr("acmTeaCode") & "" <> MySessionTools.SessionManager.Default_TeamNo Then
-                Return "此動支編號不屬於本分組。"
-            End If
-            If parHisListFlag = "9" AndAlso Not ((dr("acmWorkUserNo") & "" = strUserName AndAlso dr("acmWorkUnitNo") & "" = parUnitNo) OrElse Val(dr("assCnt") & "") > 0) Then
-                Return "此動支編號不是您承辦的資料。"
-            End If
-            parDefUnitNo = If(parLoadSortDepFlag = "0", dr("acmWorkUnitNo"), dr("acmBgtUnitNo")) & ""
-            parSMonth = Val(dr("acmMonth") & "")
-            parDefPassFlag = dr("sortPassFlag") & ""
-            Return "OK"
+            ' Without a sub-number, the first of the document's rows that passes; else the reason the first row fails.
+            Dim strMsg As String = ""
+            For Each dr As DataRow In dt.Rows
+                Dim strRowMsg As String = ""
+                If parAcmKidNum & "" <> "" AndAlso Array.IndexOf(parAcmKidNum.Split(","c), dr("acmKidNum") & "") < 0 Then
+                    strRowMsg = "此動支編號不屬於本作業的種類。"
+                ElseIf parMode = "2" AndAlso Not parShowNotUnitPassData AndAlso dr("acmUnitPassFlag") & "" <> "1" Then
+                    strRowMsg = "此動支編號的單位尚未審核。"
+                ElseIf parHisListFlag = "2" AndAlso dr("acmTeaCode") & "" <> MySessionTools.SessionManager.Default_TeamNo Then
+                    strRowMsg = "此動支編號不屬於本分組。"
+                ElseIf parHisListFlag = "9" AndAlso Not ((dr("acmWorkUserNo") & "" = strUserName AndAlso dr("acmWorkUnitNo") & "" = parUnitNo) OrElse Val(dr("assCnt") & "") > 0) Then
+                    strRowMsg = "此動支編號不是您承辦的資料。"
+                Else
+                    parDefUnitNo = If(parLoadSortDepFlag = "0", dr("acmWorkUnitNo"), dr("acmBgtUnitNo")) & ""
+                    parSMonth = Val(dr("acmMonth") & "")
+                    parDefPassFlag = dr("sortPassFlag") & ""
+                    Return "OK"
+                End If
+                If strMsg = "" Then strMsg = strRowMsg
+            Next
+            Return strMsg
         End Function
     End Class
 

@@ -470,7 +470,7 @@ Public Class FrmTrlPayForeignV1
                 Me.DDLSortMonth.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(Me.DDLSortMonth.Items, intSmonth)
                 Me.DDLSortPassFlag.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(Me.DDLSortPassFlag.Items, strDefPassFlag)
 
-                Call MoveToCurrentData(-1, Me.TBSearchSql.Text, Me.TBFindSql.Value)
+                Call MoveToCurrentData(-1, Trim(Me.TBSearchSql.Text), Me.TBFindSql.Value)
                 bolReLoadAcpPayNoPrv = True
             Else
                 Call ToolsFun.WebMsgFun.Show(strSearchMsg)
@@ -1525,7 +1525,7 @@ Public Class FrmTrlPayForeignV1
             Else
                 strPassDate = ""
                 If CBAcpUnitPassFlag.ToolTip.IndexOf("│") > 0 Then
-                    Dim strTpFlagDtm As String = CBAcpUnitPassFlag.ToolTip.Split("│")(0)
+                    Dim strTpFlagDtm As String = CBAcpUnitPassFlag.ToolTip.Split("│")(1)
                     If Right(strTpFlagDtm, 4) = "-(代)" Then
                         CBAcpUnitPassFlag.Checked = False
                         Me.CBAcpUnitPassFlag.ToolTip = ""

@@ -49,8 +49,9 @@ Namespace UC
             Return DataGrid2.Items.Cast(Of DataGridItem).Sum(Function(dgi) DirectCast(dgi.FindControl("TBdgAcvMoney"), TextBox).Text.GetDecimal())
         End Function
 
-        ''' <summary>Writes the lines the payment takes money from, and hands them, and their expense items, on to the header.</summary>
+        ''' <summary>Writes the lines the payment takes money from, each with the exchange number it had, and hands them, and their expense items, on to the header.</summary>
         Public Sub SaveData(ByVal parTrans As SqlClient.SqlTransaction)
+            Dim dtExchNo As DataTable = DBSQLTool.GetDT("SELECT acvNo, acvExchNo FROM actPayVisa" & PayKeyWhere & " AND acvExchNo IS NOT NULL", parTrans, PayKeyPars())
             DeleteData(parTrans)
             actPayVisaDT = New DataTable
             actPayVisaDT.Columns.Add("acvNo", GetType(Integer))
@@ -61,8 +62,9 @@ Namespace UC
                 If decMoney = 0 Then Continue For
                 Dim intAcvNo As Integer = DataGrid2.DataKeys(dgi.ItemIndex)
                 actPayVisaDT.Rows.Add(intAcvNo, decMoney, DirectCast(dgi.FindControl("LBdgOulName"), Label).Text)
-                DBSQLTool.ExecSql("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNoPrv, acvNo, acvMoney) VALUES (@acmYear, @acmNo, @acpPayYear, @acpPayNoPrv, @acvNo, @acvMoney)",
-                                  parTrans, PayKeyPars("@acvNo", intAcvNo, "@acvMoney", decMoney))
+                Dim drExchNo() As DataRow = dtExchNo.Select("acvNo = " & intAcvNo)
+                DBSQLTool.ExecSql("INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNoPrv, acvNo, acvMoney, acvExchNo) VALUES (@acmYear, @acmNo, @acpPayYear, @acpPayNoPrv, @acvNo, @acvMoney, @acvExchNo)",
+                                  parTrans, PayKeyPars("@acvNo", intAcvNo, "@acvMoney", decMoney, "@acvExchNo", If(drExchNo.Length = 0, Nothing, drExchNo(0)("acvExchNo"))))
             Next
             actPayVisa1DT = actPayVisaDT.DefaultView.ToTable(True, "oulOutlayName")
         End Sub

@@ -17,7 +17,8 @@ Public Class ApprovalTests
         Assert.Matches("^\d{4}/\d\d/\d\d \d\d:\d\d:\d\d$", Db.Value("SELECT acpPassDTime FROM actPay WHERE acmYear = 86 AND acmNo = 2"))
         Assert.Contains("│測試員-(代)""", p.Html)
         p = p.Post("CBAccPassFlag", "CBAccPassFlag", Nothing)
-        Assert.Equal("0,,測試員,0,1997-12-01,測試員-(代),0,0", Pass(86))
+        ' The unit's approval given on its behalf is withdrawn with it.
+        Assert.Equal("0,,測試員,0,,測試員-(代),0,0", Pass(86))
         ' Without a pass date, today's.
         p.Post("CBAccPassFlag", "CBAccPassFlag", "on", "TBAcmPassDate", "")
         Assert.StartsWith("1," & Date.Today.ToString("yyyy-MM-dd") & ",", Pass(86))

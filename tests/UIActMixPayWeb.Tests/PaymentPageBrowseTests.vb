@@ -1,4 +1,4 @@
-' Jobs P1-P6 and P13 of the payment page, and the list filters and cash-status rule they rest on.
+' Jobs P1-P6 and P13 of the payment page (P4 with S4, the search dialog's OK), and the list filters and cash-status rule they rest on.
 Public Class PaymentPageBrowseTests
     Private Const Page As String = "FrmTrlPayForeignV1.aspx?acmkidnum=A&mod="
 
@@ -54,7 +54,8 @@ Public Class PaymentPageBrowseTests
     Public Sub P3_FindByNumber_MovesToItOrSaysWhyNot()
         Db.Seed(68)
         Dim p As WebPage = Browser.SignIn(68).GetPage(Page & "2")
-        p = p.Post("TBSearchSql", "TBSearchSql", "M6803-1")
+        ' Spaces around the number are no part of it.
+        p = p.Post("TBSearchSql", "TBSearchSql", " M6803-1 ")
         Assert.Equal("M6803-1", p.Text("UCActWordNum1_LBAcmWordNum"))
         Assert.Equal("D682", p.Value("DDLSortDep"))
         Assert.Equal("尋找動支編號", p.Value("TBSearchSql"))
@@ -65,20 +66,25 @@ Public Class PaymentPageBrowseTests
         ' Found, but the list's filters leave it out: the form is not one of the menu's.
         p = Browser.SignIn(68).GetPage(Page & "2&PayFormName=混合").Post("TBSearchSql", "TBSearchSql", "M6806")
         Assert.Contains("來源資料被過濾，無法移到該筆資料。", p.Alerts()(0))
+        ' Without a sub-number, any of the document's sub-numbers that the list may hold is found.
+        Db.Exec("UPDATE actMain1 SET acmWorkUserNo = 'u9' WHERE acmYear = 68 AND acmNo = 3 AND acmNo1 = 2")
+        p = Browser.SignIn(68, "D682").GetPage(Page & "2&HisListFlag=9").Post("TBSearchSql", "TBSearchSql", "M6803")
+        Assert.Empty(p.Alerts())
+        Assert.Equal("M6803-1", p.Text("UCActWordNum1_LBAcmWordNum"))
     End Sub
 
     <Fact>
-    Public Sub P4_SearchWithTheDialogsWhereText_GridShowsTheMatches()
+    Public Sub S4_P4_TheDialogsOKHandsItsCriteriaToThePage_WhoseGridShowsTheMatches()
         Db.Seed(69)
-        Dim p As WebPage = Browser.SignIn(69).GetPage(Page & "2")
-        ' The where text the dialog's OK builds for the memo and the expense item.
-        p = p.Post("BtnSearch", "TBFindSql", " AND M.acmMemo LIKE N'%設備%' AND EXISTS (SELECT 1 FROM actVisa V WHERE V.acmYear = M.acmYear" &
-                                              " AND V.acmNo = M.acmNo AND V.codCodeVer = 69 AND V.oulOutlayCode = N'O3')")
+        Dim b As Browser = Browser.SignIn(69)
+        Dim p As WebPage = b.GetPage(Page & "2")
+        Dim strWhere As String = b.GetPage("FrmSearchPay.aspx?mod=2").Post("DDLBgtDep", "DDLBgtDep", "D692").ClickInDialog("BtnOK", "TBMemo", "設備")
+        p = p.Post("BtnSearch", "TBFindSql", strWhere)
         Assert.Equal({"M6903", "M6903"}, p.GridWordNums())
         Assert.Equal("M6903-2", p.Text("UCActWordNum1_LBAcmWordNum"))
         Assert.Empty(p.Options("UCAcpPayNoPrv1_DDLAcpPayNoPrv"))
-        p = p.Post("BtnSearch", "TBFindSql", " AND EXISTS (SELECT 1 FROM actPay P WHERE P.acmYear = M.acmYear AND P.acmNo = M.acmNo AND P.acpPayName LIKE N'%文具%')")
-        Assert.Equal({"M6902"}, p.GridWordNums())
+        strWhere = b.GetPage("FrmSearchPay.aspx?mod=2").ClickInDialog("BtnOK", "TBAcmPayName", "文具")
+        Assert.Equal({"M6902"}, p.Post("BtnSearch", "TBFindSql", strWhere).GridWordNums())
     End Sub
 
     <Fact>

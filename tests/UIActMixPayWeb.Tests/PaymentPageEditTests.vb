@@ -15,19 +15,26 @@ Public Class PaymentPageEditTests
                                          " ORDER BY acmNo, acpPayNoPrv, acvNo").Rows.Cast(Of DataRow).Select(Function(r) String.Join(",", r.ItemArray)))
     End Function
 
+    ''' <summary>While a payment is added or edited, the month, department and approval filters and the payments' list are disabled: they post nothing.</summary>
+    Private Shared Sub AssertListsDisabled(ByVal parPage As WebPage)
+        For Each strList As String In {"DDLSortMonth", "DDLSortDep", "DDLSortPassFlag", "UCAcpPayNoPrv1$DDLAcpPayNoPrv"}
+            Assert.Null(parPage.Value(strList))
+        Next
+    End Sub
+
     <Fact>
     Public Sub P7_AddTravelPaymentInMode5_SavesItsPartsTakesMoneyFromTheDaysAndApprovesForTheUnit()
         Db.Seed(76)
         Dim p As WebPage = Browser.SignIn(76).GetPage(Page & "5&acmActKind=1").Post("BtnAdd")
         Assert.Equal("4800", p.Shown(Line1))
         p = p.Post("BtnSave", "UCActPayTrl1$TBacpTrlEmpName", "李四", Day1 & "TBdgTrlDate", "76/04/01", Day1 & "TBdgTrlAddrS", "台南",
-                   Day1 & "TBdgMoney", "800", "UCActPayTrlDtl1$DGTrlDtl$ctl02$TBdgTrlDate", "1987/04/02", "UCActPayTrlDtl1$DGTrlDtl$ctl02$TBdgMoney", "300",
+                   Day1 & "TBdgMoney", "800", "UCActPayTrlDtl1$DGTrlDtl$ctl02$TBdgTrlDate", "1987/04/02", "UCActPayTrlDtl1$DGTrlDtl$ctl02$TBdgMoney", "400",
                    Line1, "1100", Line2, "0", "TBAbsenceNo", "AB-NEW")
         Assert.Empty(p.Alerts())
-        Assert.Equal("1,1,1,王小明,1200.00,,,;1,2,3,,1100.00,,1,0;2,1,2,文具行,500.00,,,", Pays(76))
+        Assert.Equal("1,1,1,王小明,1200.00,,,;1,2,3,,1200.00,,1,0;2,1,2,文具行,500.00,,,", Pays(76))
         Assert.Equal("1,1,1,1200.00,;1,2,1,1100.00,;2,1,1,500.00,", Lines(76))
         Assert.Equal("2,李四", Db.Value("SELECT acpTrlNo || ',' || acpTrlEmpName FROM actPayTrl WHERE acmYear = 76 AND acpPayNoPrv = 2"))
-        Assert.Equal("1987-04-01,台南,800.00;1987-04-02,,300.00", String.Join(";", Db.GetDT("SELECT acdTrlDate, acdTrlAddrS, acdMoney FROM actPayDtlTrl" &
+        Assert.Equal("1987-04-01,台南,800.00;1987-04-02,,400.00", String.Join(";", Db.GetDT("SELECT acdTrlDate, acdTrlAddrS, acdMoney FROM actPayDtlTrl" &
             " WHERE acmYear = 76 AND acpPayNoPrv = 2 ORDER BY acdNo").Rows.Cast(Of DataRow).Select(Function(r) CDate(r(0)).ToString("yyyy-MM-dd") & "," & r(1) & "," & r(2))))
         Assert.Equal("AB-NEW", Db.Value("SELECT absenceNo FROM relActTrlData WHERE acmYear = 76 AND acpPayNoPrv = 2"))
         Assert.Equal("2", p.Value("UCAcpPayNoPrv1$DDLAcpPayNoPrv"))
@@ -39,6 +46,7 @@ Public Class PaymentPageEditTests
         Db.Seed(77)
         Dim p As WebPage = Browser.SignIn(77).GetPage(Page & "2").Post("BtnAdd")
         Assert.Equal({"1500", "3000"}, {p.Shown(Line1), p.Shown(Line2)})
+        AssertListsDisabled(p)
         p = p.Post("BtnSave", "UCActPayMix1$TBAcpPayName", "新廠商", Line1, "1000", Line2, "200")
         Assert.Empty(p.Alerts())
         Assert.Equal("2,2,3,新廠商,1200.00,1,0,1", Pays(77).Split(";"c)(2))
@@ -53,10 +61,15 @@ Public Class PaymentPageEditTests
         Db.Seed(78)
         Dim p As WebPage = Browser.SignIn(78).GetPage(Page & "1").SelectRow(1).Post("BtnEdit")
         Assert.Equal({"500", "0"}, {p.Shown(Line1), p.Shown(Line2)})
+        AssertListsDisabled(p)
         p = p.Post("BtnSave", "UCActPayMix1$TBAcpPayName", "改名", Line1, "700", Line2, "50")
         Assert.Empty(p.Alerts())
         Assert.Equal("2,1,2,改名,750.00,,,0", Pays(78).Split(";"c)(1))
         Assert.Equal("2,1,1,700.00,;2,1,2,50.00,", String.Join(";", Lines(78).Split(";"c).Skip(1)))
+        ' Mode 2 may edit a payment whose line has an exchange number: the line keeps it.
+        Db.Exec("UPDATE actPayVisa SET acvExchNo = 'E78' WHERE acmYear = 78 AND acmNo = 2 AND acvNo = 1")
+        Browser.SignIn(78).GetPage(Page & "2").Post("BtnEdit").Post("BtnSave")
+        Assert.Equal("2,1,1,700.00,E78;2,1,2,50.00,", String.Join(";", Lines(78).Split(";"c).Skip(1)))
     End Sub
 
     <Fact>

@@ -100,6 +100,29 @@ Public Class WebPage
         Return Regex.Matches(Html, "alert\('((?:[^'\\]|\\.)*)'\)").Cast(Of Match).Select(Function(o) Regex.Unescape(o.Groups(1).Value)).ToList
     End Function
 
+    ''' <summary>
+    ''' Clicks a dialog's button as a browser would: runs the scripts the page loads and the button's onclick on the values its
+    ''' form holds, with values changed (name, value in turn), in a window whose opener holds TBFindSql. Returns what the script
+    ''' put there where it then raised the opener's BtnSearch, else Nothing.
+    ''' </summary>
+    Public Function ClickInDialog(ByVal parButtonID As String, ByVal ParamArray parValues() As String) As String
+        Dim objForm As New Dictionary(Of String, String)(Fields)
+        For i As Integer = 0 To UBound(parValues) Step 2
+            objForm(parValues(i)) = parValues(i + 1)
+        Next
+        Dim objEngine As New Jint.Engine()
+        objEngine.SetValue("fnFormValue", New Func(Of String, String)(Function(id) If(objForm.ContainsKey(id), objForm(id), Nothing)))
+        objEngine.Execute("var opener = { closed: false, sql: { value: '' }, __doPostBack: function (t) { opener.target = t; }," &
+                          " document: { getElementById: function (id) { return id == 'TBFindSql' ? opener.sql : null; } } };" &
+                          "var window = { opener: opener, close: function () { } };" &
+                          "var document = { getElementById: function (id) { var v = fnFormValue(id); return v == null ? null : { value: v }; } };")
+        For Each m As Match In Regex.Matches(Html, "<script src=""([^""]+)""")
+            objEngine.Execute(_browser.Send(New Uri(New Uri(Url), m.Groups(1).Value).ToString, Nothing).Html)
+        Next
+        objEngine.Execute(Attributes(Regex.Match(Html, "<input\b[^>]*id=""" & parButtonID & """[^>]*>").Value)("onclick"))
+        Return If(objEngine.Evaluate("opener.target").ToString = "BtnSearch", objEngine.Evaluate("opener.sql.value").ToString, Nothing)
+    End Function
+
     ''' <summary>The enabled submit buttons.</summary>
     Public ReadOnly Property Buttons As ICollection(Of String)
         Get
