@@ -7,8 +7,9 @@ Namespace DB.BaseSql.DAT
         ''' The year's documents (M), a row for each sub-number (M1) where there are any, with the
         ''' columns of the payment page's grid. Each filter applies where it is given: kinds (comma
         ''' list), document, word number, months up to parEMonth, work or budget unit, sub-number
-        ''' (from 0), and the caller's where text over M and M1. Arguments that the callers pass only
-        ''' as constants are named and take no part.
+        ''' (from 0), and the caller's where text over M and M1 with its parameters (name and value in
+        ''' turn). The order is a column and its direction, as the grid's sorting writes it, or none.
+        ''' Arguments that the callers pass only as constants are named and take no part.
         ''' </summary>
         Public Shared Function GetAllActMainDT(ByVal parAcmYear As Integer, ByVal parAcmKidNum As String, ByVal parAcmExchNo As Integer,
                                                ByVal parAcmNo As Integer, ByVal parAcmWordNum As String, ByVal parActFlag As String,
@@ -17,7 +18,7 @@ Namespace DB.BaseSql.DAT
                                                ByVal parAcpPayNoPrv As Integer, ByVal parAcmTrlNo As Integer, ByVal parAcmNo1 As Integer,
                                                ByVal parField As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String,
                                                ByVal parListKind As Integer, ByVal parFormName As String, ByVal parTeaCode As String,
-                                               ByVal parValidFlag As String, ByVal parOneRow As String) As DataTable
+                                               ByVal parValidFlag As String, ByVal parOneRow As String, ByVal ParamArray parWherePars() As Object) As DataTable
             Dim strSql As String = "SELECT M.acmYear, M.acmNo, COALESCE(M1.acmNo1, 0) AS acmNo1, M.acmWordNum," &
                 " COALESCE(M1.acmDate, M.acmDate) AS acmDate, M.acmMonth, COALESCE(M1.acmWorkUnitNo, M.acmWorkUnitNo) AS acmWorkUnitNo," &
                 " D.depName AS acmWorkUnitName, M.acmBgtUnitNo, M.acmMemo, COALESCE(M1.acmMoney, M.acmMoney) AS acmMoney, M.acmKidNum," &
@@ -47,6 +48,8 @@ Namespace DB.BaseSql.DAT
             If parAcmNo1 >= 0 Then strSql &= " AND COALESCE(M1.acmNo1, 0) = @acmNo1" : lstPars.AddRange({"@acmNo1", parAcmNo1})
             ' The where text is kept in brackets so that an Or in it stays inside the year.
             strSql &= " AND (1 = 1 " & parWhereTxt & ")"
+            lstPars.AddRange(parWherePars)
+            If Not System.Text.RegularExpressions.Regex.IsMatch(parOrderTxt & "", "^\w+ (ASC|DESC)$") Then parOrderTxt = ""
             strSql &= " ORDER BY " & If(parOrderTxt & "" <> "", parOrderTxt, "acmNo DESC, acmNo1 DESC")
             Return DBSQLTool.GetDT(strSql, Nothing, lstPars.ToArray)
         End Function
@@ -89,11 +92,55 @@ Namespace DB.ActMixPay.DAT
                                                ByVal parAcpPayNoPrv As Integer, ByVal parAcmTrlNo As Integer, ByVal parAcmNo1 As Integer,
                                                ByVal parField As String, ByVal parWhereTxt As String, ByVal parOrderTxt As String,
                                                ByVal parListKind As Integer, ByVal parFormName As String, ByVal parTeaCode As String,
-                                               ByVal parValidFlag As String, ByVal parOneRow As String) As DataTable
+                                               ByVal parValidFlag As String, ByVal parOneRow As String, ByVal ParamArray parWherePars() As Object) As DataTable
             Return DB.BaseSql.DAT.BaseAct.GetAllActMainDT(parAcmYear, parAcmKidNum, parAcmExchNo, parAcmNo, parAcmWordNum, parActFlag,
                                                           parSMonth, parEMonth, parAcmDate, parWorkUnitNo, parBgtUnitNo, parAcpPayNo,
                                                           parAcpPayNoPrv, parAcmTrlNo, parAcmNo1, parField, parWhereTxt, parOrderTxt,
-                                                          parListKind, parFormName, parTeaCode, parValidFlag, parOneRow)
+                                                          parListKind, parFormName, parTeaCode, parValidFlag, parOneRow, parWherePars)
+        End Function
+
+        ''' <summary>
+        ''' The where text over the list query's M and M1 of the search dialog's criteria, which its OK hands to the page's
+        ''' TBFindSql as a query string of the filled-in controls' ids and values. Each value goes into parPars as a
+        ''' parameter (name and value in turn); a criterion it does not know is left out.
+        ''' </summary>
+        Public Shared Function GetFindWhereTxt(ByVal parFindTxt As String, ByVal parPars As List(Of Object)) As String
+            Const strLine As String = " AND EXISTS (SELECT 1 FROM actVisa V WHERE V.acmYear = M.acmYear AND V.acmNo = M.acmNo AND "
+            Dim objFind As Specialized.NameValueCollection = HttpUtility.ParseQueryString(parFindTxt & "")
+            Dim strWhere As String = ""
+            For Each strKey As String In objFind.AllKeys
+                Dim strPar As String = "@" & strKey, objValue As Object = objFind(strKey)
+                Dim strParts() As String = (objValue & ":").Split(":"c)
+                Select Case strKey
+                    Case "DDLBgtDep" : strWhere &= " AND M.acmBgtUnitNo = " & strPar
+                    Case "DDLWorkDep" : strWhere &= " AND ISNULL(M1.acmWorkUnitNo, M.acmWorkUnitNo) = " & strPar
+                    Case "DDLAccKind" : strWhere &= " AND M.acmAccKind = " & strPar
+                    Case "DDLBgtSource" ' year:department
+                        strWhere &= " AND M.acmYear = @BgtSourceYear AND M.acmBgtUnitNo = " & strPar
+                        parPars.AddRange({"@BgtSourceYear", CInt(Val(strParts(0)))}) : objValue = strParts(1)
+                    Case "DDLWorkUnit" : strWhere &= " AND M.acmBizNo = " & strPar
+                    Case "DDLMonth" : strWhere &= " AND M.acmMonth = " & strPar : objValue = CInt(Val(objValue))
+                    Case "DDLPlan" : strWhere &= strLine & "V.plaPlanCode = " & strPar & ")"
+                    Case "DDLOul" ' version:code
+                        strWhere &= strLine & "V.codCodeVer = @OulCodeVer AND V.oulOutlayCode = " & strPar & ")"
+                        parPars.AddRange({"@OulCodeVer", CInt(Val(strParts(0)))}) : objValue = strParts(1)
+                    Case "DDLPayKind" : strWhere &= " AND M.acmPayKind = " & strPar
+                    Case "TBStaff" : strWhere &= " AND ISNULL(M1.acmWorkUserNo, M.acmWorkUserNo) LIKE " & strPar : objValue = "%" & objValue & "%"
+                    Case "TBMemo" : strWhere &= " AND M.acmMemo LIKE " & strPar : objValue = "%" & objValue & "%"
+                    Case "TBMoney" : strWhere &= " AND ISNULL(M1.acmMoney, M.acmMoney) = " & strPar : objValue = CDec(Val(objValue))
+                    Case "TBAcvMemo" : strWhere &= strLine & "V.acvMemo LIKE " & strPar & ")" : objValue = "%" & objValue & "%"
+                    Case "TBacvMoney" : strWhere &= strLine & "V.acvMoney = " & strPar & ")" : objValue = CDec(Val(objValue))
+                    Case "TBAcmWordNum" : strWhere &= " AND M.acmWordNum LIKE " & strPar : objValue = objValue & "%"
+                    Case "DDLFinalKind" : strWhere &= " AND ISNULL(M.acmFinalFlag, '0') = " & strPar
+                    Case "DDLLevelKind" : strWhere &= " AND ISNULL(M1.acmNo1, 0) " & If(objValue = "1", "> 0", "= 0") : Continue For
+                    Case "TBAcmPayName"
+                        strWhere &= " AND EXISTS (SELECT 1 FROM actPay P WHERE P.acmYear = M.acmYear AND P.acmNo = M.acmNo AND P.acpPayName LIKE " & strPar & ")"
+                        objValue = "%" & objValue & "%"
+                    Case Else : Continue For
+                End Select
+                parPars.AddRange({strPar, objValue})
+            Next
+            Return strWhere
         End Function
 
         ''' <summary>The pay number of the document's payment; 0 where there is none.</summary>
@@ -102,12 +149,13 @@ Namespace DB.ActMixPay.DAT
                                           Nothing, "@acmYear", parAcmYear, "@acmNo", parAcmNo, "@acpPayYear", parAcpPayYear, "@acpPayNoPrv", parAcpPayNoPrv) & "")
         End Function
 
-        ''' <summary>Writes the accounting office's approval of the payment: flag, date, user and time.</summary>
+        ''' <summary>Writes the accounting office's approval of the payment: flag, date, user and time, on the transaction handed in.</summary>
         Public Shared Sub UpdateAccPassFlag(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer,
                                             ByVal parAcpPayYear As Integer, ByVal parAcpPayNoPrv As Integer, ByVal parPassFlag As String,
-                                            ByVal parPassDate As String, ByVal parPassUser As String, ByVal parModifyDTime As String)
+                                            ByVal parPassDate As String, ByVal parPassUser As String, ByVal parModifyDTime As String,
+                                            ByVal parCn As SqlConnection, ByVal parCm As SqlCommand, ByVal parTrans As SqlTransaction)
             DBSQLTool.ExecSql("UPDATE actPay SET acpPassFlag = @flag, acpPassDate = @date, acpPassUser = @user, acpPassDTime = @dtime" &
-                              " WHERE acmYear = @acmYear AND acmNo = @acmNo AND acpPayYear = @acpPayYear AND acpPayNoPrv = @acpPayNoPrv", Nothing,
+                              " WHERE acmYear = @acmYear AND acmNo = @acmNo AND acpPayYear = @acpPayYear AND acpPayNoPrv = @acpPayNoPrv", parTrans,
                               "@flag", parPassFlag, "@date", DBSQLTool.DateOrNull(parPassDate), "@user", parPassUser, "@dtime", parModifyDTime,
                               "@acmYear", parAcmYear, "@acmNo", parAcmNo, "@acpPayYear", parAcpPayYear, "@acpPayNoPrv", parAcpPayNoPrv)
         End Sub

@@ -83,8 +83,8 @@ Public Class FrmTrlPayForeignV1
         intUsrNo = ToolsFun.StrFun.atoi(System.Web.HttpContext.Current.Session("default_UserSysNo"))
         intUsePowerNo = ToolsFun.StrFun.atoi(DB.sysMenu.DAT.sysMenuBZ.Request("usePowerNo", True))
 
+        AddHandler objUCActPayTrlDtl.GetAcpTrlNo, AddressOf SetAcpTrlNo
         If Not IsPostBack Then
-            AddHandler objUCActPayTrlDtl.GetAcpTrlNo, AddressOf SetAcpTrlNo
             Me.DDLSortMonth.SelectedIndex = intDefMonth
 
 
@@ -445,7 +445,7 @@ Public Class FrmTrlPayForeignV1
             Dim strAcmWordNum As String, intAcmExchNo As Integer
             strStrTmp = Trim(Me.TBSearchSql.Text).Split("-")
             strAcmWordNum = strStrTmp(0)
-            If UBound(strStrTmp) >= 1 Then intAcmExchNo = strStrTmp(1)
+            If UBound(strStrTmp) >= 1 Then intAcmExchNo = ToolsFun.StrFun.atoi(strStrTmp(1))
 
             Dim strDefUnitNo As String = ""
             Dim strDefPassFlag As String = ""
@@ -470,7 +470,7 @@ Public Class FrmTrlPayForeignV1
                 Me.DDLSortMonth.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(Me.DDLSortMonth.Items, intSmonth)
                 Me.DDLSortPassFlag.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(Me.DDLSortPassFlag.Items, strDefPassFlag)
 
-                Call MoveToCurrentData(-1, Trim(Me.TBSearchSql.Text), Me.TBFindSql.Value)
+                Call MoveToCurrentData(-1, strAcmWordNum & IIf(intAcmExchNo > 0, "-" & intAcmExchNo, ""), Me.TBFindSql.Value)
                 bolReLoadAcpPayNoPrv = True
             Else
                 Call ToolsFun.WebMsgFun.Show(strSearchMsg)
@@ -615,6 +615,8 @@ Public Class FrmTrlPayForeignV1
                 parWhereBaseTxt += " And dbo.fn_GetSortPassFlagByMixPay(IsNull(M1.acmYear, M.acmYear), IsNull(M1.acmNo, M.acmNo),IsNull(M1.acmNo1,0),'" & Me.DDLSortPassFlag.SelectedValue & "') ='" & Me.DDLSortPassFlag.SelectedValue & "'"
         End Select
 
+        Dim lstFindPars As New List(Of Object)
+        parWhereTxt = DB.ActMixPay.DAT.ActMixPayFun.GetFindWhereTxt(parWhereTxt, lstFindPars)
         parWhereTxt += parWhereBaseTxt
 
         strPayFormName = MyClassLibrary.GetMenuMnuMode.GetMenuModeKeyVal("PayFormName")
@@ -657,7 +659,7 @@ Public Class FrmTrlPayForeignV1
 
         tmpdt = DB.ActMixPay.DAT.ActMixPayFun.GetAllActMainDT(MySessionTools.SessionManager.Default_Year, objParamBox.Get_AcmKidNum, 0, parAcmNo, parAcmWordNum, "1", parSMonth, DDLSortMonth.SelectedValue, Nothing, parWorkUnitNo, parBgtUnitNo,
                                                           -1, 0, 0, -1, parField, parWhereTxt, parOrderTxt, 2,
-                                                          Nothing, Nothing, "1", "0")
+                                                          Nothing, Nothing, "1", "0", lstFindPars.ToArray)
 
         Return tmpdt
 
@@ -1520,7 +1522,7 @@ Public Class FrmTrlPayForeignV1
                 strPassDate = MyExtensionsTools.ExtenDate.ToMyWesternDate(Me.TBAcmPassDate.Text) '轉成西元年寫入db
 
                 If strPassDate.ToString = "" Then
-                    strPassDate = MyExtensionsTools.ExtenDate.ToMyChineseDate(Now.Date)
+                    strPassDate = Format(Now.Date, "yyyy/MM/dd")
                 End If
             Else
                 strPassDate = ""
@@ -1541,7 +1543,7 @@ Public Class FrmTrlPayForeignV1
                 Call DB.ActToOldAcc.BIZ.PayVisaToAccData.DeleteAccVisaData(intDefYear, intAcmNo, 0, 0, intDefYear, 0, objUCAcpPayNoPrv.acpPayNoPrv, 0, parSqlCm, parSqlCn, parSqlTrans)
             End If
 
-            Call DB.ActMixPay.DAT.ActMixPayFun.UpdateAccPassFlag(MySessionTools.SessionManager.Default_Year, intAcmNo, intAcmNo1, MySessionTools.SessionManager.Default_Year, objUCAcpPayNoPrv.acpPayNoPrv, IIf(CBAccPassFlag.Checked, "1", "0"), strPassDate, MySessionTools.SessionManager.Login_UserName, strModifyDTime)
+            Call DB.ActMixPay.DAT.ActMixPayFun.UpdateAccPassFlag(MySessionTools.SessionManager.Default_Year, intAcmNo, intAcmNo1, MySessionTools.SessionManager.Default_Year, objUCAcpPayNoPrv.acpPayNoPrv, IIf(CBAccPassFlag.Checked, "1", "0"), strPassDate, MySessionTools.SessionManager.Login_UserName, strModifyDTime, parSqlCn, parSqlCm, parSqlTrans)
 
             If Me.CBAcpUnitPassFlag.ToolTip.Replace("│", "") = "" Then
                 Call DB.BaseSql.DAT.BasePayMDL.UpdateAcpUnitPassFlag("actPay", intDefYear, intAcmNo, IIf(CBAcpUnitPassFlag.Checked, "1", "0"), strPassDate, MySessionTools.SessionManager.Login_UserName & "-(代)", -1, intAcmNo1, -1, intDefYear, objUCAcpPayNoPrv.acpPayNo, -1, Nothing, parSqlCn, parSqlCm, parSqlTrans)
@@ -1656,6 +1658,8 @@ Public Class FrmTrlPayForeignV1
             Else
                 Throw ex
             End If
+        Finally
+            If bolSqlTrans = True Then MyDBTools.DBSQLTool.CloseCn(parSqlCn, parSqlCm, parSqlTrans)
         End Try
 
     End Sub
@@ -1681,6 +1685,8 @@ Public Class FrmTrlPayForeignV1
             Else
                 Throw ex
             End If
+        Finally
+            If bolSqlTrans = True Then MyDBTools.DBSQLTool.CloseCn(parsqlCn, Nothing, parSqlTrans)
         End Try
 
     End Sub

@@ -5,7 +5,7 @@ function fnOpenSetting(strSettingID, strQuery) {
     window.open(strUrl + (strUrl.indexOf("?") < 0 ? "?" : "&") + strQuery.replace(/^&/, ""), strSettingID);
 }
 function fnCallSearchDialog() {
-    // The search runs when the dialog hands back its where text, not on this click.
+    // The search runs when the dialog hands back its criteria, not on this click.
     if (window.event) window.event.preventDefault();
     window.open("FrmSearchPay.aspx?mod=" + document.getElementById("TBModFlag").value, "FrmSearchPay", "width=760,height=520");
 }

@@ -20,7 +20,14 @@ Public Class ApprovalTests
         ' The unit's approval given on its behalf is withdrawn with it.
         Assert.Equal("0,,測試員,0,,測試員-(代),0,0", Pass(86))
         ' Without a pass date, today's.
-        p.Post("CBAccPassFlag", "CBAccPassFlag", "on", "TBAcmPassDate", "")
+        p = p.Post("CBAccPassFlag", "CBAccPassFlag", "on", "TBAcmPassDate", "")
+        Assert.StartsWith("1," & Date.Today.ToString("yyyy-MM-dd") & ",", Pass(86))
+        Assert.Equal(Date.Today.ToString("yyyy'/'MM'/'dd"), Db.Value("SELECT acmFinalDTime FROM actMain WHERE acmYear = 86 AND acmNo = 2"))
+        ' Where a later step fails, the approval's change is rolled back with it.
+        Db.Exec("CREATE OR REPLACE FUNCTION test_refuse_final() RETURNS trigger LANGUAGE plpgsql AS $$ BEGIN RAISE EXCEPTION 'final flag refused'; END $$;" &
+                "CREATE OR REPLACE TRIGGER test_refuse_final BEFORE UPDATE OF acmFinalFlag ON actMain FOR EACH ROW WHEN (NEW.acmMemo = 'refuse final')" &
+                " EXECUTE FUNCTION test_refuse_final();UPDATE actMain SET acmMemo = 'refuse final' WHERE acmYear = 86 AND acmNo = 2")
+        Assert.Contains("final flag refused", p.Post("CBAccPassFlag", "CBAccPassFlag", Nothing).Alerts()(0))
         Assert.StartsWith("1," & Date.Today.ToString("yyyy-MM-dd") & ",", Pass(86))
     End Sub
 

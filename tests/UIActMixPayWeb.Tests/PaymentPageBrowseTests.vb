@@ -59,6 +59,10 @@ Public Class PaymentPageBrowseTests
         Assert.Equal("M6803-1", p.Text("UCActWordNum1_LBAcmWordNum"))
         Assert.Equal("D682", p.Value("DDLSortDep"))
         Assert.Equal("尋找動支編號", p.Value("TBSearchSql"))
+        ' A sub-number that is no number is none.
+        p = p.Post("TBSearchSql", "TBSearchSql", "M6803-x")
+        Assert.Empty(p.Alerts())
+        Assert.Equal("M6803-2", p.Text("UCActWordNum1_LBAcmWordNum"))
         p = p.Post("TBSearchSql", "TBSearchSql", "X999")
         Assert.Equal({"查無此動支編號：X999"}, p.Alerts())
         Assert.Equal({"此動支編號的單位尚未審核。"}, p.Post("TBSearchSql", "TBSearchSql", "M6805").Alerts())
@@ -78,13 +82,15 @@ Public Class PaymentPageBrowseTests
         Db.Seed(69)
         Dim b As Browser = Browser.SignIn(69)
         Dim p As WebPage = b.GetPage(Page & "2")
-        Dim strWhere As String = b.GetPage("FrmSearchPay.aspx?mod=2").Post("DDLBgtDep", "DDLBgtDep", "D692").ClickInDialog("BtnOK", "TBMemo", "設備")
-        p = p.Post("BtnSearch", "TBFindSql", strWhere)
+        Dim strFind As String = b.GetPage("FrmSearchPay.aspx?mod=2").Post("DDLBgtDep", "DDLBgtDep", "D692").ClickInDialog("BtnOK", "TBMemo", "設備")
+        ' The criteria, not SQL: the page's list query makes them its where text with parameters.
+        Assert.Equal("DDLBgtDep=D692&TBMemo=" & Uri.EscapeDataString("設備"), strFind)
+        p = p.Post("BtnSearch", "TBFindSql", strFind)
         Assert.Equal({"M6903", "M6903"}, p.GridWordNums())
         Assert.Equal("M6903-2", p.Text("UCActWordNum1_LBAcmWordNum"))
         Assert.Empty(p.Options("UCAcpPayNoPrv1_DDLAcpPayNoPrv"))
-        strWhere = b.GetPage("FrmSearchPay.aspx?mod=2").ClickInDialog("BtnOK", "TBAcmPayName", "文具")
-        Assert.Equal({"M6902"}, p.Post("BtnSearch", "TBFindSql", strWhere).GridWordNums())
+        strFind = b.GetPage("FrmSearchPay.aspx?mod=2").ClickInDialog("BtnOK", "TBAcmPayName", "文具")
+        Assert.Equal({"M6902"}, p.Post("BtnSearch", "TBFindSql", strFind).GridWordNums())
     End Sub
 
     <Fact>
