@@ -22,9 +22,9 @@ Public Class FrmTrlPayForeignV1
     Private strMenuID As String
     Private strAcmWordNum As String
     Private strLoadAddMe As String = ""
-    Private strAddAcmNo As Integer
-    Private strAddAcmNo1 As Integer
-    Private strAddAcmYear As Integer
+    Private intAddAcmNo As Integer
+    Private intAddAcmNo1 As Integer
+    Private intAddAcmYear As Integer
     Private bolReLoadAcpPayNoPrv As Boolean = False
     Private objUCAcpPayNoPrv As UC.UCAcpPayNoPrv
     Private objUCAcmWordNum As UC.UCActWordNum
@@ -43,7 +43,7 @@ Public Class FrmTrlPayForeignV1
 
 #Region " Web 表單設計工具產生的程式碼 "
 
-    Private Sub FrmTrlPayForeign_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+    Private Sub FrmTrlPayForeignV1_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         Me.CheckAuthentication = True
         Me.CheckSession = True
         Me.AddMetaNoCache = True
@@ -51,11 +51,11 @@ Public Class FrmTrlPayForeignV1
 
 #End Region
 
-    Private Sub FrmTrlPayForeign_InitComplete(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.InitComplete
+    Private Sub FrmTrlPayForeignV1_InitComplete(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.InitComplete
 
     End Sub
 
-    Private Sub FrmTrlPayForeign_PreInit(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreInit
+    Private Sub FrmTrlPayForeignV1_PreInit(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreInit
 
     End Sub
 
@@ -168,9 +168,9 @@ Public Class FrmTrlPayForeignV1
 
             If Me.DataGrid1.Items.Count > 0 Then
                 Call CheckGrid1IndexValide()
-                If strAddAcmNo <> 0 Then
-                    Call MoveToCurrentData(Me.strAddAcmNo, Nothing, Nothing, Nothing, Me.strAddAcmNo1)
-                    Me.strAddAcmNo = Nothing
+                If intAddAcmNo <> 0 Then
+                    Call MoveToCurrentData(Me.intAddAcmNo, Nothing, Nothing, Nothing, Me.intAddAcmNo1)
+                    Me.intAddAcmNo = Nothing
                 Else
                     Dim intAcmNo As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo")
                     Dim intAcmNo1 As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1")
@@ -218,9 +218,9 @@ Public Class FrmTrlPayForeignV1
         End If
 
         strCallReportMenuAct = "&acmYear=" & intDefYear & "&acmNo=" & intAcmNo & "&acmwordnum=" & Me.objUCAcmWordNum.AcmWordNum & "&acmNo1=" & intAcmNo1 & "&acpPayYear=" & intDefYear & "&acpPayNo=" & intAcpPayNo & "&acpPayNoPrv=" & Me.objUCAcpPayNoPrv.acpPayNoPrv & "&acmkidnum=" & objParamBox.Get_AcmKidNum & "&PageDataQty=" & objParamBox.Item("PageDataQty").ToString
-        Dim hdfBtnPayDtlData As HtmlControls.HtmlInputButton = Me.FindControl("BtnPayDtlData")
-        If hdfBtnPayDtlData IsNot Nothing Then
-            hdfBtnPayDtlData.Attributes.Add("onclick", "fnCallPayDtlDialog('" & strCallReportMenuAct & "');")
+        Dim btnShowPayDtlData As HtmlControls.HtmlInputButton = Me.FindControl("BtnPayDtlData")
+        If btnShowPayDtlData IsNot Nothing Then
+            btnShowPayDtlData.Attributes.Add("onclick", "fnCallPayDtlDialog('" & strCallReportMenuAct & "');")
         End If
 
         Call SetControlsEnable2()
@@ -284,8 +284,8 @@ Public Class FrmTrlPayForeignV1
             .AcmNo1 = acmno1
 
             .acpPayYear = MySessionTools.SessionManager.Default_Year
-            Dim intTmp As Integer = objUCAcpPayNoPrv.acpPayNoPrv
-            .acpPayNoPrv = IIf(intTmp = 0, -1, intTmp)
+            Dim intAcpPayNoPrv As Integer = objUCAcpPayNoPrv.acpPayNoPrv
+            .acpPayNoPrv = IIf(intAcpPayNoPrv = 0, -1, intAcpPayNoPrv)
 
             .acmActKind = strDefAcmActKind
 
@@ -441,11 +441,11 @@ Public Class FrmTrlPayForeignV1
 
     Protected Sub TBSearchSql_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TBSearchSql.TextChanged
         If Trim(TBSearchSql.Text) <> "" Then
-            Dim strStrTmp() As String
+            Dim strSearchParts() As String
             Dim strAcmWordNum As String, intAcmExchNo As Integer
-            strStrTmp = Trim(Me.TBSearchSql.Text).Split("-")
-            strAcmWordNum = strStrTmp(0)
-            If UBound(strStrTmp) >= 1 Then intAcmExchNo = ToolsFun.StrFun.atoi(strStrTmp(1))
+            strSearchParts = Trim(Me.TBSearchSql.Text).Split("-")
+            strAcmWordNum = strSearchParts(0)
+            If UBound(strSearchParts) >= 1 Then intAcmExchNo = ToolsFun.StrFun.atoi(strSearchParts(1))
 
             Dim strDefUnitNo As String = ""
             Dim strDefPassFlag As String = ""
@@ -1099,15 +1099,15 @@ Public Class FrmTrlPayForeignV1
             If Me.PageAction = cePageAction.txtUpdate Then
                 If (UpdateEditData() = "N") Then Exit Sub
                 strLoadAddMe = objUCAcmWordNum.AcmWordNum
-                strAddAcmYear = intDefYear
-                strAddAcmNo = intAcmNo
-                strAddAcmNo1 = intAcmNo1
+                intAddAcmYear = intDefYear
+                intAddAcmNo = intAcmNo
+                intAddAcmNo1 = intAcmNo1
             ElseIf Me.PageAction = cePageAction.txtCreate Then
                 If (UpdateAddData() = "N") Then Exit Sub
                 strLoadAddMe = objUCAcmWordNum.AcmWordNum
-                strAddAcmYear = intDefYear
-                strAddAcmNo = intAcmNo
-                strAddAcmNo1 = intAcmNo1
+                intAddAcmYear = intDefYear
+                intAddAcmNo = intAcmNo
+                intAddAcmNo1 = intAcmNo1
                 Call ClearGrid1Index()
             End If
 
@@ -1527,8 +1527,8 @@ Public Class FrmTrlPayForeignV1
             Else
                 strPassDate = ""
                 If CBAcpUnitPassFlag.ToolTip.IndexOf("│") > 0 Then
-                    Dim strTpFlagDtm As String = CBAcpUnitPassFlag.ToolTip.Split("│")(1)
-                    If Right(strTpFlagDtm, 4) = "-(代)" Then
+                    Dim strUnitPassUser As String = CBAcpUnitPassFlag.ToolTip.Split("│")(1)
+                    If Right(strUnitPassUser, 4) = "-(代)" Then
                         CBAcpUnitPassFlag.Checked = False
                         Me.CBAcpUnitPassFlag.ToolTip = ""
                     End If
