@@ -205,8 +205,7 @@ Public Class FrmTrlPayForeignV1
             intAcmNo1 = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1").ToString.ToMyInteger
         End If
 
-        Dim intAcpPayNo As Integer = 0
-        intAcpPayNo = DB.ActMixPay.DAT.ActMixPayFun.GetAcpPayNoByAcpPayNoPrv(intDefYear, intAcmNo, intDefYear, Me.objUCAcpPayNoPrv.acpPayNoPrv)
+        Dim intAcpPayNo As Integer = DB.ActMixPay.DAT.ActMixPayFun.GetAcpPayNoByAcpPayNoPrv(intDefYear, intAcmNo, intDefYear, Me.objUCAcpPayNoPrv.acpPayNoPrv)
 
         Dim strCallReportMenuAct As String
         If Me.strDefAcmActKind = "1" Then
@@ -363,8 +362,7 @@ Public Class FrmTrlPayForeignV1
 
     Private Sub GetCurrentData(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmNo1 As Integer = 0, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
 
-        Dim tmpdt As New DataTable
-        tmpdt = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, objParamBox.Get_AcmKidNum, 0,
+        Dim tmpdt As DataTable = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, objParamBox.Get_AcmKidNum, 0,
                             parAcmNo, parAcmWordNum, "1", 0, 0, Nothing, Nothing, Nothing, -1, 0, 0,
                             parAcmNo1, Nothing, parWhereTxt, parOrderTxt, 2, "", Nothing, "1", "1")
         With tmpdt
@@ -380,7 +378,7 @@ Public Class FrmTrlPayForeignV1
 
     Private Sub MoveToCurrentData(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing, Optional ByVal parAcmNo1 As Integer = 0)
 
-        Dim tmpdt As New DataTable
+        Dim tmpdt As DataTable
         If objParamBox.Get_LoadSortDepFlag = "0" Then
             tmpdt = LoadGrid1Data(parWorkUnitNo:=Me.DDLSortDep.SelectedValue, parWhereTxt:=TBFindSql.Value)
         Else
@@ -428,8 +426,7 @@ Public Class FrmTrlPayForeignV1
                 Call ShowGridSelectData(tmpdt.DefaultView(FindedIdx).Row)
             End With
         Else
-            Dim ErrMsg As String = ""
-            ErrMsg = "來源資料被過濾，無法移到該筆資料。" & vbCrLf & "可能原因：" & vbCrLf & "1.請示階段尚未審核。" & vbCrLf & "2.再簽階段尚未審核。"
+            Dim ErrMsg As String = "來源資料被過濾，無法移到該筆資料。" & vbCrLf & "可能原因：" & vbCrLf & "1.請示階段尚未審核。" & vbCrLf & "2.再簽階段尚未審核。"
             ToolsFun.WebMsgFun.Show(ErrMsg)
         End If
     End Sub
@@ -450,10 +447,7 @@ Public Class FrmTrlPayForeignV1
             Dim strDefUnitNo As String = ""
             Dim strDefPassFlag As String = ""
             Dim intSmonth As Integer = 0
-            Dim intEmonth As Integer = 0
-            Dim intDefIDNO As Integer = 0
-            Dim strSearchMsg As String
-            strSearchMsg = DB.CDCTrl.DAT.CoreFun.ChkSearchAcmWordNumP(intDefYear, strAcmWordNum, intAcmExchNo,
+            Dim strSearchMsg As String = DB.CDCTrl.DAT.CoreFun.ChkSearchAcmWordNumP(intDefYear, strAcmWordNum, intAcmExchNo,
                                                                       objParamBox.Get_Mode, MySessionTools.SessionManager.Default_UnitNo,
                                                                       objParamBox.Get_AcmKidNum,
                                                                       "", "M", objParamBox.Get_LoadSortDepFlag, objParamBox.Get_ShowNotUnitPassData,
@@ -536,7 +530,7 @@ Public Class FrmTrlPayForeignV1
     Private Sub BindGrid1Data(Optional ByVal parAcmNo As Integer = -1, Optional ByVal parAcmWordNum As String = Nothing, Optional ByVal parSMonth As Integer = 0, Optional ByVal parEMonth As Integer = 0,
                               Optional ByVal parWorkUnitNo As String = Nothing, Optional ByVal parBgtUnitNo As String = Nothing, Optional ByVal parField As String = Nothing, Optional ByVal parWhereTxt As String = Nothing, Optional ByVal parOrderTxt As String = Nothing)
 
-        Dim tmpdt As New DataTable
+        Dim tmpdt As DataTable
         If objParamBox.Get_LoadSortDepFlag = 0 Then
             tmpdt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth <> 0, parEMonth, Me.DDLSortMonth.SelectedValue), parWorkUnitNo:=Me.DDLSortDep.SelectedValue, parField:=parField, parWhereTxt:=TBFindSql.Value, parOrderTxt:=TBOrderTxt.Value)
         Else
@@ -573,8 +567,6 @@ Public Class FrmTrlPayForeignV1
                 Me.DDLSortDep.SelectedIndex = -1
             End If
         End If
-
-        Dim tmpdt As DataTable
 
         '2. Qry User Process Data
         Dim strHisListFlag As String = objParamBox.Get_HisListFlag & ""
@@ -657,11 +649,9 @@ Public Class FrmTrlPayForeignV1
             End If
         End If
 
-        tmpdt = DB.ActMixPay.DAT.ActMixPayFun.GetAllActMainDT(MySessionTools.SessionManager.Default_Year, objParamBox.Get_AcmKidNum, 0, parAcmNo, parAcmWordNum, "1", parSMonth, DDLSortMonth.SelectedValue, Nothing, parWorkUnitNo, parBgtUnitNo,
+        Return DB.ActMixPay.DAT.ActMixPayFun.GetAllActMainDT(MySessionTools.SessionManager.Default_Year, objParamBox.Get_AcmKidNum, 0, parAcmNo, parAcmWordNum, "1", parSMonth, DDLSortMonth.SelectedValue, Nothing, parWorkUnitNo, parBgtUnitNo,
                                                           -1, 0, 0, -1, parField, parWhereTxt, parOrderTxt, 2,
                                                           Nothing, Nothing, "1", "0", lstFindPars.ToArray)
-
-        Return tmpdt
 
     End Function
 
@@ -935,15 +925,6 @@ Public Class FrmTrlPayForeignV1
             End With
         End If
 
-
-        Dim tmpCB As CheckBox = Me.FindControl("CBEPayment")
-        If tmpCB IsNot Nothing Then
-            With tmpCB
-                .Checked = False
-                .ToolTip = ""
-            End With
-        End If
-
     End Sub
 
     Private Sub ClearMasterData()
@@ -1029,11 +1010,10 @@ Public Class FrmTrlPayForeignV1
         End If
 
         '帶入前一筆資料
-        Dim tmpdt As New DataTable
         Dim acmno As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo")
         Dim acmno1 As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1")
         Dim strAcmWordNum As String = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmWordNum")
-        tmpdt = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, objParamBox.Get_AcmKidNum, 0,
+        Dim tmpdt As DataTable = DB.BaseSql.DAT.BaseAct.GetAllActMainDT(intDefYear, objParamBox.Get_AcmKidNum, 0,
                                                        acmno, strAcmWordNum, "1", 0, 0, Nothing, Nothing, Nothing, -1, 0, 0,
                                                        acmno1, Nothing, Nothing, Nothing, 2, "", Nothing, "1", "1")
         With tmpdt
@@ -1291,8 +1271,6 @@ Public Class FrmTrlPayForeignV1
     '-- 更新資料庫(編輯資料) --------------------------------------------------------------------------------
     Private Function UpdateEditData() As String
         '更新資料庫
-        Const strFunName As String = "UpdateData"
-
         Dim sysCn As System.Data.SqlClient.SqlConnection = Nothing
         Dim sysCm As System.Data.SqlClient.SqlCommand = Nothing
         Dim sysTrans As System.Data.SqlClient.SqlTransaction = Nothing
@@ -1396,8 +1374,6 @@ Public Class FrmTrlPayForeignV1
     End Function
 
     Private Function UpdateAddData() As String
-        Const strFunName As String = "UpdateAddData"
-
         Dim sysCn As System.Data.SqlClient.SqlConnection = Nothing
         Dim sysCm As System.Data.SqlClient.SqlCommand = Nothing
         Dim sysTrans As System.Data.SqlClient.SqlTransaction = Nothing
@@ -1521,7 +1497,7 @@ Public Class FrmTrlPayForeignV1
             If CBAccPassFlag.Checked Then
                 strPassDate = MyExtensionsTools.ExtenDate.ToMyWesternDate(Me.TBAcmPassDate.Text) '轉成西元年寫入db
 
-                If strPassDate.ToString = "" Then
+                If strPassDate = "" Then
                     strPassDate = Format(Now.Date, "yyyy/MM/dd")
                 End If
             Else
@@ -1599,8 +1575,7 @@ Public Class FrmTrlPayForeignV1
                 intAcmNo1 = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1").ToString.ToMyInteger
             End If
 
-            Dim strPassDate As String = "", strAcmPassDate As String = "", strUserName As String = ""
-            strUserName = MySessionTools.SessionManager.Login_UserName
+            Dim strAcmPassDate As String = ""
 
             Dim strAcpPassDate As String = ""
             If CBAcpUnitPassFlag.Checked Then
@@ -1886,8 +1861,7 @@ Public Class FrmTrlPayForeignV1
             intAcmNo = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo").ToString.ToMyInteger
             intAcmNo1 = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1").ToString.ToMyInteger
         End If
-        Dim intAcpPayNo As Integer = 0
-        intAcpPayNo = DB.ActMixPay.DAT.ActMixPayFun.GetAcpPayNoByAcpPayNoPrv(intDefYear, intAcmNo, intDefYear, Me.objUCAcpPayNoPrv.acpPayNoPrv)
+        Dim intAcpPayNo As Integer = DB.ActMixPay.DAT.ActMixPayFun.GetAcpPayNoByAcpPayNoPrv(intDefYear, intAcmNo, intDefYear, Me.objUCAcpPayNoPrv.acpPayNoPrv)
         Dim strDataStatus As String = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, intAcmNo, intDefYear, intAcpPayNo, Sys.BusinessLayer.Info.SysSessions.default_Level)
 
         If Me.PageAction <> cePageAction.txtCreate AndAlso Me.PageAction <> cePageAction.txtUpdate Then
