@@ -56,7 +56,7 @@ Public Class FrmSearch
                 ToolsFun.WebDDListFun.SetItems(DDLWorkDep, DB.BasicData.DAT.BasicDataDT.GetDepDT(, strDefDepNo, , strdate))
             End If
 
-            ToolsFun.WebDDListFun.SetItems(DDLAccKind, DB.BasicData.DAT.BasicDataDT.GetAccKindDT(, , , , ), "......")
+            ToolsFun.WebDDListFun.SetItems(DDLAccKind, DB.BasicData.DAT.BasicDataDT.GetAccKindDT(), "......")
 
 
             '-----------------------------------------------

@@ -53,13 +53,13 @@ Partial Class FrmSearchPay
         ' current year the lists are filtered as of today, for example "2024/5/7" with no zero
         ' padding.
         If (intDefYear + 1911) = DateTime.Today.Year Then
-            strBizDate = CStr(intDefYear + 1911) & "/" &
-                                        CStr(DateTime.Today.Month) & "/" &
-                                        CStr(DateTime.Today.Day)
+            strBizDate = (intDefYear + 1911) & "/" &
+                                        DateTime.Today.Month & "/" &
+                                        DateTime.Today.Day
         Else
             ' For any other year the filter date is the last day of that year, for example
             ' "2024/12/31".
-            strBizDate = CStr(intDefYear + 1911) & "/12/31"
+            strBizDate = (intDefYear + 1911) & "/12/31"
         End If
         ' The lists are filled only on the first request. On postbacks they keep their items
         ' and selections from view state.
@@ -123,11 +123,11 @@ Partial Class FrmSearchPay
         Dim strBizDate As String
         ' Same filter date rule as in Page_Load.
         If (intDefYear + 1911) = DateTime.Today.Year Then
-            strBizDate = CStr(intDefYear + 1911) & "/" &
-                                        CStr(DateTime.Today.Month) & "/" &
-                                        CStr(DateTime.Today.Day)
+            strBizDate = (intDefYear + 1911) & "/" &
+                                        DateTime.Today.Month & "/" &
+                                        DateTime.Today.Day
         Else
-            strBizDate = CStr(intDefYear + 1911) & "/12/31"
+            strBizDate = (intDefYear + 1911) & "/12/31"
         End If
 
         dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanDT(Nothing, intDefYear, DDLBgtDep.SelectedValue, Nothing, strBizDate, Nothing, ":", False, 1, Nothing, Nothing, False, False)
@@ -138,11 +138,11 @@ Partial Class FrmSearchPay
 
         Dim strBizDate As String
         If (intDefYear + 1911) = DateTime.Today.Year Then
-            strBizDate = CStr(intDefYear + 1911) & "/" &
-                                        CStr(DateTime.Today.Month) & "/" &
-                                        CStr(DateTime.Today.Day)
+            strBizDate = (intDefYear + 1911) & "/" &
+                                        DateTime.Today.Month & "/" &
+                                        DateTime.Today.Day
         Else
-            strBizDate = CStr(intDefYear + 1911) & "/12/31"
+            strBizDate = (intDefYear + 1911) & "/12/31"
         End If
         ' Same "version:code" parsing as in Page_Load.
         Dim aryOulCode() As String = DDLOul.SelectedValue.Split(":")
