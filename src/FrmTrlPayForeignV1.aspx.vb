@@ -552,7 +552,7 @@ Public Class FrmTrlPayForeignV1
 
         '補搜尋過濾條件
         '************************************************************************************************
-        Dim parWhereBaseTxt As String = ""
+        Dim strWhereBaseTxt As String = ""
 
         '1.搜尋文號時，月份歸零
         If strAcmWordNum <> "" Then
@@ -572,7 +572,7 @@ Public Class FrmTrlPayForeignV1
         Dim strHisListFlag As String = objParamBox.Get_HisListFlag & ""
         Select Case strHisListFlag
             Case "9" 'mySision
-                parWhereBaseTxt += " AND ( ( ISNULL(M1.acmWorkUserNo, M.acmWorkUserNo)= '" & MySessionTools.SessionManager.Default_UserName & "' And IsNull(M1.acmWorkUnitNo, M.acmWorkUnitNo) = '" & MySessionTools.SessionManager.Default_UnitNo & "')  " & vbCrLf &
+                strWhereBaseTxt += " AND ( ( ISNULL(M1.acmWorkUserNo, M.acmWorkUserNo)= '" & MySessionTools.SessionManager.Default_UserName & "' And IsNull(M1.acmWorkUnitNo, M.acmWorkUnitNo) = '" & MySessionTools.SessionManager.Default_UnitNo & "')  " & vbCrLf &
                     "       OR " & vbCrLf &
                     "       (SELECT COUNT(*) " & vbCrLf &
                     "               FROM actMain1Ass MA " & vbCrLf &
@@ -581,7 +581,7 @@ Public Class FrmTrlPayForeignV1
                     "       ) > 0" & vbCrLf &
                     "    )     " & vbCrLf
             Case "2"
-                parWhereBaseTxt += " And M.acmTeaCode='" & MySessionTools.SessionManager.Default_TeamNo & "'" '一般文書承辦員只能看到自己的分組編號的單
+                strWhereBaseTxt += " And M.acmTeaCode='" & MySessionTools.SessionManager.Default_TeamNo & "'" '一般文書承辦員只能看到自己的分組編號的單
         End Select
 
         '3.
@@ -590,26 +590,26 @@ Public Class FrmTrlPayForeignV1
             Dim strArray As String() = objParamBox.Get_AcmKidNum.Split(New String() {","}, StringSplitOptions.None)
             strAcmKidNum = String.Join("','", strArray)
         End If
-        parWhereBaseTxt += " And IsNull(M.acmKidNum,'') IN ('" & strAcmKidNum & "') " & vbCrLf
+        strWhereBaseTxt += " And IsNull(M.acmKidNum,'') IN ('" & strAcmKidNum & "') " & vbCrLf
 
         If objParamBox.Get_Mode = "2" AndAlso objParamBox.Get_ShowNotUnitPassData = False Then
-            parWhereBaseTxt += "  And IsNull(M.acmUnitPassFlag,'0')='1' "
+            strWhereBaseTxt += "  And IsNull(M.acmUnitPassFlag,'0')='1' "
         End If
         If objParamBox.Item("acmActKind").ToString <> "" Then
-            parWhereBaseTxt += " And IsNull(M.acmActKind, '0')='" & objParamBox.Item("acmActKind").ToString & "'" & vbCrLf
+            strWhereBaseTxt += " And IsNull(M.acmActKind, '0')='" & objParamBox.Item("acmActKind").ToString & "'" & vbCrLf
         End If
 
         'sortpassflag
         Select Case Me.DDLSortPassFlag.SelectedValue
             Case "0" '已審核
-                parWhereBaseTxt += " And dbo.fn_GetSortPassFlagByMixPay(IsNull(M1.acmYear, M.acmYear), IsNull(M1.acmNo, M.acmNo),IsNull(M1.acmNo1,0),'" & Me.DDLSortPassFlag.SelectedValue & "') ='" & Me.DDLSortPassFlag.SelectedValue & "'"
+                strWhereBaseTxt += " And dbo.fn_GetSortPassFlagByMixPay(IsNull(M1.acmYear, M.acmYear), IsNull(M1.acmNo, M.acmNo),IsNull(M1.acmNo1,0),'" & Me.DDLSortPassFlag.SelectedValue & "') ='" & Me.DDLSortPassFlag.SelectedValue & "'"
             Case "1" '待審核
-                parWhereBaseTxt += " And dbo.fn_GetSortPassFlagByMixPay(IsNull(M1.acmYear, M.acmYear), IsNull(M1.acmNo, M.acmNo),IsNull(M1.acmNo1,0),'" & Me.DDLSortPassFlag.SelectedValue & "') ='" & Me.DDLSortPassFlag.SelectedValue & "'"
+                strWhereBaseTxt += " And dbo.fn_GetSortPassFlagByMixPay(IsNull(M1.acmYear, M.acmYear), IsNull(M1.acmNo, M.acmNo),IsNull(M1.acmNo1,0),'" & Me.DDLSortPassFlag.SelectedValue & "') ='" & Me.DDLSortPassFlag.SelectedValue & "'"
         End Select
 
         Dim lstFindPars As New List(Of Object)
         parWhereTxt = DB.ActMixPay.DAT.ActMixPayFun.GetFindWhereTxt(parWhereTxt, lstFindPars)
-        parWhereTxt += parWhereBaseTxt
+        parWhereTxt += strWhereBaseTxt
 
         strPayFormName = MyClassLibrary.GetMenuMnuMode.GetMenuModeKeyVal("PayFormName")
         Dim strPayForm As String = ""
@@ -1204,14 +1204,14 @@ Public Class FrmTrlPayForeignV1
         Dim intAcmNo As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo")
         Dim intAcmNo1 As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1")
 
-        Dim parAcpPayNoPrv, parAcpPayNo As Integer
+        Dim intAcpPayNoPrv, intAcpPayNo As Integer
 
-        parAcpPayNoPrv = objUCAcpPayNoPrv.acpPayNoPrv
-        parAcpPayNo = objUCAcpPayNoPrv.acpPayNo
+        intAcpPayNoPrv = objUCAcpPayNoPrv.acpPayNoPrv
+        intAcpPayNo = objUCAcpPayNoPrv.acpPayNo
 
         Try
 
-            tmpdt = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, intAcmNo, intDefYear, parAcpPayNoPrv, True, sysCn, sysTrans)
+            tmpdt = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, intAcmNo, intDefYear, intAcpPayNoPrv, True, sysCn, sysTrans)
 
             If strSentFlag = "1" Then
                 'sysDep 
@@ -1220,7 +1220,7 @@ Public Class FrmTrlPayForeignV1
 
             If Me.strDefAcmActKind = "1" Then
                 'Trl
-                Call DB.CDCTrl.DAT.relActTrlDataFun.UpdateRelActTrlData(intDefYear, intAcmNo, intAcmNo1, intDefYear, 0, parAcpPayNoPrv, Me.TBAbsenceNo.Value, False, sysCn, sysTrans)
+                Call DB.CDCTrl.DAT.relActTrlDataFun.UpdateRelActTrlData(intDefYear, intAcmNo, intAcmNo1, intDefYear, 0, intAcpPayNoPrv, Me.TBAbsenceNo.Value, False, sysCn, sysTrans)
             End If
 
             '刪除動支經費訂單資料
@@ -1237,7 +1237,7 @@ Public Class FrmTrlPayForeignV1
 
 
             '檢查動支金額
-            Dim tmpdt1 As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, intAcmNo, intDefYear, parAcpPayNoPrv, sysCn, sysTrans)
+            Dim tmpdt1 As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, intAcmNo, intDefYear, intAcpPayNoPrv, sysCn, sysTrans)
             tmpdt.Merge(tmpdt1)
             tmpdt = BL.ActBudgetCheck.Biz.DataTableFun.GetDistinctDT(tmpdt)
             Dim CheckOverBudgetMonth As String = (System.Configuration.ConfigurationManager.AppSettings("CheckOverBudgetMonth") & "")
@@ -1283,10 +1283,10 @@ Public Class FrmTrlPayForeignV1
             Dim acmno As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo")
             Dim acmno1 As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1")
 
-            Dim parAcpPayNoPrv, parAcpPayNo As Integer
+            Dim intAcpPayNoPrv, intAcpPayNo As Integer
 
-            parAcpPayNoPrv = objUCAcpPayNoPrv.acpPayNoPrv
-            parAcpPayNo = objUCAcpPayNoPrv.acpPayNo
+            intAcpPayNoPrv = objUCAcpPayNoPrv.acpPayNoPrv
+            intAcpPayNo = objUCAcpPayNoPrv.acpPayNo
 
             '--刪除接收後資料
             If strSentFlag = "1" Then
@@ -1295,26 +1295,26 @@ Public Class FrmTrlPayForeignV1
             End If
 
             '--檢查動支金額
-            Dim actCheckBudgetTransDT As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, parAcpPayNoPrv, True, sysCn, sysTrans)
+            Dim actCheckBudgetTransDT As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, intAcpPayNoPrv, True, sysCn, sysTrans)
 
             '--更新舊資料
             With Me.objUCActPayVisaMix
-                .acpPayNoPrv = parAcpPayNoPrv
-                .acpPayNoNew = parAcpPayNo
+                .acpPayNoPrv = intAcpPayNoPrv
+                .acpPayNoNew = intAcpPayNo
                 Call .SaveData(sysTrans)
             End With
 
             If Me.strDefAcmActKind = "1" Then
                 'Trl資料
                 With Me.objUCActPayTrlDtl
-                    .acpPayNoPrv = parAcpPayNoPrv
+                    .acpPayNoPrv = intAcpPayNoPrv
                     .acpPayYear = MySessionTools.SessionManager.Default_Year
                     .AcpTrlNo = objUCActPayTrl.AcpTrlNo
                     Call .SaveData(sysTrans)
                 End With
 
                 With Me.objUCActPayTrl
-                    .acpPayNoPrv = parAcpPayNoPrv
+                    .acpPayNoPrv = intAcpPayNoPrv
                     .acpPayYear = MySessionTools.SessionManager.Default_Year
                     Call .SaveData(sysTrans)
                 End With
@@ -1322,22 +1322,22 @@ Public Class FrmTrlPayForeignV1
 
             'pay
             With Me.objUCActPay
-                .acpPayNoPrv = parAcpPayNoPrv
+                .acpPayNoPrv = intAcpPayNoPrv
                 .acpPayYear = MySessionTools.SessionManager.Default_Year
-                .acpPayNoNew = parAcpPayNo
+                .acpPayNoNew = intAcpPayNo
                 .actPayVisaDT = objUCActPayVisaMix.actPayVisaDT
                 .actPayVisa1DT = objUCActPayVisaMix.actPayVisa1DT
                 Call .SaveData(sysTrans)
             End With
 
             If Me.strDefAcmActKind = "1" Then
-                Call BL.CDCTrl.Biz.CheckTrlData.UpdateMainTableMoneyTrl2(MySessionTools.SessionManager.Default_Year, acmno, acmno1, MySessionTools.SessionManager.Default_Year, parAcpPayNoPrv, sysCn, sysTrans)
+                Call BL.CDCTrl.Biz.CheckTrlData.UpdateMainTableMoneyTrl2(MySessionTools.SessionManager.Default_Year, acmno, acmno1, MySessionTools.SessionManager.Default_Year, intAcpPayNoPrv, sysCn, sysTrans)
 
-                Call DB.CDCTrl.DAT.relActTrlDataFun.UpdateRelActTrlData(intDefYear, acmno, acmno1, intDefYear, 0, parAcpPayNoPrv, Me.TBAbsenceNo.Value, True, sysCn, sysTrans)
+                Call DB.CDCTrl.DAT.relActTrlDataFun.UpdateRelActTrlData(intDefYear, acmno, acmno1, intDefYear, 0, intAcpPayNoPrv, Me.TBAbsenceNo.Value, True, sysCn, sysTrans)
             End If
 
             '檢查動支金額
-            Dim tmpdt As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, parAcpPayNoPrv, sysCn, sysTrans)
+            Dim tmpdt As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, intAcpPayNoPrv, sysCn, sysTrans)
             actCheckBudgetTransDT.Merge(tmpdt)
             actCheckBudgetTransDT = BL.ActBudgetCheck.Biz.DataTableFun.GetDistinctDT(actCheckBudgetTransDT)
             Dim CheckOverBudgetMonth As String = (System.Configuration.ConfigurationManager.AppSettings("CheckOverBudgetMonth") & "")
@@ -1385,31 +1385,31 @@ Public Class FrmTrlPayForeignV1
             Dim acmno1 As Integer = MyWebTools.ObjCtrlTool.GetCtrlVal(DataGrid1.Items(DataGrid1.SelectedIndex), "LBdgAcmNo1")
 
             '找出最大動支預算追加減次數
-            Dim parAcpPayNoPrv As Integer = DB.ActMixPay.DAT.DAL.actPayMix.GetNewAcpPayNoPrv(MySessionTools.SessionManager.Default_Year, acmno, acmno1, sysCn)
+            Dim intAcpPayNoPrv As Integer = DB.ActMixPay.DAT.DAL.actPayMix.GetNewAcpPayNoPrv(MySessionTools.SessionManager.Default_Year, acmno, acmno1, sysCn)
 
             Dim acpPayNo As Integer = DB.ActMixPay.DAT.DAL.actPayMix.GetNewAcpPayNoMix(MySessionTools.SessionManager.Default_Year, acmno)
 
             '--檢查動支金額
-            Dim actCheckBudgetTransDT As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, parAcpPayNoPrv, True, sysCn, sysTrans)
+            Dim actCheckBudgetTransDT As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, intAcpPayNoPrv, True, sysCn, sysTrans)
 
             '--更新舊資料
-            objUCAcpPayNoPrv.acpPayNoPrv = parAcpPayNoPrv
+            objUCAcpPayNoPrv.acpPayNoPrv = intAcpPayNoPrv
             With Me.objUCActPayVisaMix
-                .acpPayNoPrv = parAcpPayNoPrv
+                .acpPayNoPrv = intAcpPayNoPrv
                 .acpPayNoNew = acpPayNo
                 Call .SaveData(sysTrans)
             End With
 
             If Me.strDefAcmActKind = "1" Then
                 With Me.objUCActPayTrlDtl
-                    .acpPayNoPrv = parAcpPayNoPrv
+                    .acpPayNoPrv = intAcpPayNoPrv
                     .acpPayYear = MySessionTools.SessionManager.Default_Year
                     .AcpTrlNo = objUCActPayTrl.AcpTrlNo
                     Call .SaveData(sysTrans)
                 End With
 
                 With Me.objUCActPayTrl
-                    .acpPayNoPrv = parAcpPayNoPrv
+                    .acpPayNoPrv = intAcpPayNoPrv
                     .acpPayYear = MySessionTools.SessionManager.Default_Year
                     Call .SaveData(sysTrans)
                 End With
@@ -1417,7 +1417,7 @@ Public Class FrmTrlPayForeignV1
 
             'pay
             With Me.objUCActPay
-                .acpPayNoPrv = parAcpPayNoPrv
+                .acpPayNoPrv = intAcpPayNoPrv
                 .acpPayYear = MySessionTools.SessionManager.Default_Year
                 .acpPayNoNew = acpPayNo
                 .actPayVisaDT = objUCActPayVisaMix.actPayVisaDT
@@ -1426,12 +1426,12 @@ Public Class FrmTrlPayForeignV1
             End With
 
             If Me.strDefAcmActKind = "1" Then
-                Call BL.CDCTrl.Biz.CheckTrlData.UpdateMainTableMoneyTrl2(MySessionTools.SessionManager.Default_Year, acmno, acmno1, MySessionTools.SessionManager.Default_Year, parAcpPayNoPrv, sysCn, sysTrans)
-                Call DB.CDCTrl.DAT.relActTrlDataFun.UpdateRelActTrlData(intDefYear, acmno, acmno1, intDefYear, 0, parAcpPayNoPrv, Me.TBAbsenceNo.Value, True, sysCn, sysTrans)
+                Call BL.CDCTrl.Biz.CheckTrlData.UpdateMainTableMoneyTrl2(MySessionTools.SessionManager.Default_Year, acmno, acmno1, MySessionTools.SessionManager.Default_Year, intAcpPayNoPrv, sysCn, sysTrans)
+                Call DB.CDCTrl.DAT.relActTrlDataFun.UpdateRelActTrlData(intDefYear, acmno, acmno1, intDefYear, 0, intAcpPayNoPrv, Me.TBAbsenceNo.Value, True, sysCn, sysTrans)
             End If
 
             '檢查動支金額
-            Dim tmpdt As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, parAcpPayNoPrv, sysCn, sysTrans)
+            Dim tmpdt As DataTable = BL.ActBudgetCheck.Biz.ActDataFun.GetActPayVisaMixDT(intDefYear, acmno, intDefYear, intAcpPayNoPrv, sysCn, sysTrans)
             actCheckBudgetTransDT.Merge(tmpdt)
             actCheckBudgetTransDT = BL.ActBudgetCheck.Biz.DataTableFun.GetDistinctDT(actCheckBudgetTransDT)
             Dim CheckOverBudgetMonth As String = (System.Configuration.ConfigurationManager.AppSettings("CheckOverBudgetMonth") & "")
