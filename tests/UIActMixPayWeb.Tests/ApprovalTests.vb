@@ -1,4 +1,4 @@
-' Jobs P11 and P12, and the old accounting system's exchange numbers they hand out.
+' The accounting office's and the unit's approvals, and the old accounting system's exchange numbers they hand out.
 Public Class ApprovalTests
     Private Const Page As String = "FrmTrlPayForeignV1.aspx?acmkidnum=A&mod="
 
@@ -10,7 +10,7 @@ Public Class ApprovalTests
     End Function
 
     <Fact>
-    Public Sub P11_TickAndUntickAccountingApproval()
+    Public Sub TickAndUntickAccountingApproval()
         Db.Seed(86)
         Dim p As WebPage = Browser.SignIn(86).GetPage(Page & "2").Post("CBAccPassFlag", "CBAccPassFlag", "on", "TBAcmPassDate", "86/12/01")
         Assert.Equal("1,1997-12-01,測試員,0,1997-12-01,測試員-(代),1,1", Pass(86))
@@ -32,7 +32,7 @@ Public Class ApprovalTests
     End Sub
 
     <Fact>
-    Public Sub P12_UnitApproval()
+    Public Sub UnitApproval()
         Db.Seed(87)
         Dim p As WebPage = Browser.SignIn(87).GetPage(Page & "5").SelectRow(1).Post("CBAcpUnitPassFlag", "CBAcpUnitPassFlag", "on")
         Assert.Equal(",,,1," & Date.Today.ToString("yyyy-MM-dd") & ",測試員,0,", Pass(87))

@@ -1,9 +1,9 @@
-' Jobs P1-P6 and P13 of the payment page (P4 with S4, the search dialog's OK), and the list filters and cash-status rule they rest on.
+' Opening, filtering, finding, searching (through the search dialog's OK), selecting, paging and sorting on the payment page, its print buttons, and the list filters and cash-status rule they rest on.
 Public Class PaymentPageBrowseTests
     Private Const Page As String = "FrmTrlPayForeignV1.aspx?acmkidnum=A&mod="
 
     <Fact>
-    Public Sub P1_OpenTravelKind_ShowsTheDocumentWithItsPaymentTravelDataAndCashStatus()
+    Public Sub OpenTravelKind_ShowsTheDocumentWithItsPaymentTravelDataAndCashStatus()
         Db.Seed(65)
         Dim p As WebPage = Browser.SignIn(65).GetPage(Page & "2&acmActKind=1")
         Assert.Equal({"T6501"}, p.GridWordNums())
@@ -21,7 +21,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub P1_OpenOtherKindInMode1_ListsTheUnitsDocumentsAndShowsTheFirstWithoutPayment()
+    Public Sub OpenOtherKindInMode1_ListsTheUnitsDocumentsAndShowsTheFirstWithoutPayment()
         Db.Seed(66)
         Dim p As WebPage = Browser.SignIn(66).GetPage(Page & "1")
         Assert.Equal({"D661"}, p.Options("DDLSortDep"))
@@ -35,7 +35,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub P2_FilterByMonthDepartmentAndApprovalState_GridFollows()
+    Public Sub FilterByMonthDepartmentAndApprovalState_GridFollows()
         Db.Seed(67)
         Db.Exec("UPDATE actPay SET acpPassFlag = '1' WHERE acmYear = 67 AND acmNo = 2")
         Dim p As WebPage = Browser.SignIn(67).GetPage(Page & "2")
@@ -51,7 +51,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub P3_FindByNumber_MovesToItOrSaysWhyNot()
+    Public Sub FindByNumber_MovesToItOrSaysWhyNot()
         Db.Seed(68)
         Dim p As WebPage = Browser.SignIn(68).GetPage(Page & "2")
         ' Spaces around the number are no part of it.
@@ -78,7 +78,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub S4_P4_TheDialogsOKHandsItsCriteriaToThePage_WhoseGridShowsTheMatches()
+    Public Sub TheDialogsOKHandsItsCriteriaToThePage_WhoseGridShowsTheMatches()
         Db.Seed(69)
         Dim b As Browser = Browser.SignIn(69)
         Dim p As WebPage = b.GetPage(Page & "2")
@@ -94,7 +94,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub P5_SelectAnotherRowOrPayment_DetailsFollow()
+    Public Sub SelectAnotherRowOrPayment_DetailsFollow()
         Db.Seed(70)
         Db.Exec("INSERT INTO actPay (acmYear, acmNo, acmNo1, acpPayYear, acpPayNoPrv, acpPayNo, acpPayName, acpMoney, acpPassFlag, acpPassDate, acpPassUser, acpPassDTime)" &
                 " VALUES (70, 2, 0, 70, 2, 5, '第二家', 300, '1', '1981-05-06', '會計甲', '1981/05/06 10:00:00');" &
@@ -116,7 +116,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub P6_PageAndSort_PagesMoveAndAColumnSortsUpThenDown()
+    Public Sub PageAndSort_PagesMoveAndAColumnSortsUpThenDown()
         Db.Seed(71)
         Db.Exec(String.Join(";", Enumerable.Range(10, 12).Select(Function(n) "INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmMonth, acmWorkUnitNo, acmKidNum, acmUnitPassFlag)" &
                                                                           " VALUES (71, " & n & ", 'N71" & n & "', 1, 'D711', 'A', '1')")))
@@ -133,7 +133,7 @@ Public Class PaymentPageBrowseTests
     End Sub
 
     <Fact>
-    Public Sub P13_PrintAndPaymentDetail_CarryTheDocumentsKeys()
+    Public Sub PrintAndPaymentDetail_CarryTheDocumentsKeys()
         Db.Seed(72)
         Dim p As WebPage = Browser.SignIn(72).GetPage(Page & "2&acmActKind=1&PageDataQty=20")
         Dim strKeys As String = "&amp;acmYear=72&amp;acmNo=1&amp;acmwordnum=T7201&amp;acmNo1=0&amp;acpPayYear=72&amp;acpPayNo=1&amp;acpPayNoPrv=1&amp;acmkidnum=A"

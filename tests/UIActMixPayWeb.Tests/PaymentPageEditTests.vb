@@ -1,4 +1,4 @@
-' Jobs P7-P10 of the payment page, and the rules the save and delete chains rest on.
+' Adding, editing, cancelling and deleting payments, and the rules the save and delete chains rest on.
 Public Class PaymentPageEditTests
     Private Const Page As String = "FrmTrlPayForeignV1.aspx?acmkidnum=A&mod="
     Private Const Line1 As String = "UCActPayVisaMix1$DataGrid2$ctl01$TBdgAcvMoney"
@@ -23,7 +23,7 @@ Public Class PaymentPageEditTests
     End Sub
 
     <Fact>
-    Public Sub P7_AddTravelPaymentInMode5_SavesItsPartsTakesMoneyFromTheDaysAndApprovesForTheUnit()
+    Public Sub AddTravelPaymentInMode5_SavesItsPartsTakesMoneyFromTheDaysAndApprovesForTheUnit()
         Db.Seed(76)
         Dim p As WebPage = Browser.SignIn(76).GetPage(Page & "5&acmActKind=1").Post("BtnAdd")
         Assert.Equal("4800", p.Shown(Line1))
@@ -42,7 +42,7 @@ Public Class PaymentPageEditTests
     End Sub
 
     <Fact>
-    Public Sub P7_AddPaymentInMode2_TakesTheNextNumbersAndIsApprovedWithTheUnitsFieldsOnItsBehalf()
+    Public Sub AddPaymentInMode2_TakesTheNextNumbersAndIsApprovedWithTheUnitsFieldsOnItsBehalf()
         Db.Seed(77)
         Dim p As WebPage = Browser.SignIn(77).GetPage(Page & "2").Post("BtnAdd")
         Assert.Equal({"1500", "3000"}, {p.Shown(Line1), p.Shown(Line2)})
@@ -57,7 +57,7 @@ Public Class PaymentPageEditTests
     End Sub
 
     <Fact>
-    Public Sub P8_EditPayment_SavesHeaderAndLines()
+    Public Sub EditPayment_SavesHeaderAndLines()
         Db.Seed(78)
         Dim p As WebPage = Browser.SignIn(78).GetPage(Page & "1").SelectRow(1).Post("BtnEdit")
         Assert.Equal({"500", "0"}, {p.Shown(Line1), p.Shown(Line2)})
@@ -73,7 +73,7 @@ Public Class PaymentPageEditTests
     End Sub
 
     <Fact>
-    Public Sub P9_CancelAnAdd_SavesNothingAndBrowsesAgain()
+    Public Sub CancelAnAdd_SavesNothingAndBrowsesAgain()
         Db.Seed(79)
         Dim p As WebPage = Browser.SignIn(79).GetPage(Page & "2").Post("BtnAdd")
         p = p.Post("BtnCancel", "UCActPayMix1$TBAcpPayName", "不要", Line1, "100")
@@ -83,7 +83,7 @@ Public Class PaymentPageEditTests
     End Sub
 
     <Fact>
-    Public Sub P10_DeleteTravelPayment_RemovesAllItsPartsAndTheLink()
+    Public Sub DeleteTravelPayment_RemovesAllItsPartsAndTheLink()
         Db.Seed(80)
         Dim p As WebPage = Browser.SignIn(80).GetPage(Page & "1&acmActKind=1").Post("BtnDelete")
         Assert.Empty(p.Alerts())

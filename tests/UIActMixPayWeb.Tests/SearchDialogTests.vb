@@ -1,8 +1,8 @@
-' Jobs S1-S3 of the search dialogs, FrmSearchPay (all arguments) and FrmSearch (the defaults).
+' The search dialogs' lists, FrmSearchPay (all arguments) and FrmSearch (the defaults).
 Public Class SearchDialogTests
 
     <Fact>
-    Public Sub S1_OpenInMode5_ListsOnlyTheUsersUnitAsHostAndEveryListOfTheYear()
+    Public Sub OpenInMode5_ListsOnlyTheUsersUnitAsHostAndEveryListOfTheYear()
         Db.Seed(61)
         Dim page As WebPage = Browser.SignIn(61).GetPage("FrmSearchPay.aspx?mod=5")
         Assert.Equal({"", "D611"}, page.Options("DDLBgtDep"))
@@ -18,7 +18,7 @@ Public Class SearchDialogTests
     End Sub
 
     <Fact>
-    Public Sub S1_OpenInMode1_ListsOnlyTheUsersUnitAsWorkDepartmentWithoutBlank()
+    Public Sub OpenInMode1_ListsOnlyTheUsersUnitAsWorkDepartmentWithoutBlank()
         Db.Seed(62)
         Dim page As WebPage = Browser.SignIn(62).GetPage("FrmSearch.aspx?mod=1")
         Assert.Equal({"D621"}, page.Options("DDLWorkDep"))
@@ -29,7 +29,7 @@ Public Class SearchDialogTests
     End Sub
 
     <Fact>
-    Public Sub S2_PickHostDepartment_ListsItsPlans()
+    Public Sub PickHostDepartment_ListsItsPlans()
         Db.Seed(63)
         Dim page As WebPage = Browser.SignIn(63).GetPage("FrmSearchPay.aspx?mod=2")
         Assert.Equal({"", "P1", "P2"}, page.Post("DDLBgtDep", "DDLBgtDep", "D631").Options("DDLPlan"))
@@ -37,7 +37,7 @@ Public Class SearchDialogTests
     End Sub
 
     <Fact>
-    Public Sub S3_PickPlan_ReloadsItemsByDepartmentAndTheItemChosen()
+    Public Sub PickPlan_ReloadsItemsByDepartmentAndTheItemChosen()
         Db.Seed(64)
         Dim page As WebPage = Browser.SignIn(64).GetPage("FrmSearchPay.aspx?mod=2").Post("DDLBgtDep", "DDLBgtDep", "D641")
         ' No item chosen ("" is not "version:code"): all the department's items.
