@@ -5,14 +5,14 @@ Module Program
 
     Sub Main(args As String())
         Pg = NpgsqlDataSource.Create(args(1))
-        Dim l As New TcpListener(IPAddress.Loopback, CInt(args(0)))
-        l.Start()
+        Dim listener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
+        listener.Start()
         Console.WriteLine("SqlServerStandIn listening on 127.0.0.1:" & args(0))
         Do
-            Dim s As New Session(l.AcceptTcpClient())
-            Dim t As New Thread(AddressOf s.Run)
-            t.IsBackground = True
-            t.Start()
+            Dim clientSession As New Session(listener.AcceptTcpClient())
+            Dim worker As New Thread(AddressOf clientSession.Run)
+            worker.IsBackground = True
+            worker.Start()
         Loop
     End Sub
 End Module
@@ -24,13 +24,13 @@ Class Session
     Shared ReadOnly PreLoginReply As Byte() = {0, 0, 26, 0, 6, 1, 0, 32, 0, 1, 2, 0, 33, 0, 1, 3, 0, 34, 0, 4, 4, 0, 38, 0, 1, &HFF,
         15, 0, 7, &HD0, 0, 0, 2, 0, 0, 0, 0, 0, 0} ' VERSION, ENCRYPT_NOT_SUP, INSTOPT, THREADID, MARS off
     Shared LastTx As Long
-    ReadOnly Cli As TcpClient, S As NetworkStream
-    ReadOnly O As New MemoryStream, W As BinaryWriter
+    ReadOnly Client As TcpClient, Net As NetworkStream
+    ReadOnly Reply As New MemoryStream, Writer As BinaryWriter
     Dim PacketSize As Integer = 4096, Failed As Boolean
     Dim Conn As NpgsqlConnection, Tx As NpgsqlTransaction, TxId As Long
 
     Sub New(c As TcpClient)
-        Cli = c : c.NoDelay = True : S = c.GetStream() : W = New BinaryWriter(O)
+        Client = c : c.NoDelay = True : Net = c.GetStream() : Writer = New BinaryWriter(Reply)
     End Sub
 
     Sub Run()
@@ -45,7 +45,7 @@ Class Session
                     Env(18, None, None)
                 End If
                 Select Case ty
-                    Case 18 : W.Write(PreLoginReply)
+                    Case 18 : Writer.Write(PreLoginReply)
                     Case 16 : Login(m)
                     Case 1 : Dim h = BitConverter.ToInt32(m, 0) : Exec(Encoding.Unicode.GetString(m, h, m.Length - h), Nothing, False)
                     Case 3 : Rpc(m)
@@ -58,7 +58,7 @@ Class Session
         Catch
         Finally
             Try : EndTx(False) : Catch : End Try
-            Cli.Close()
+            Client.Close()
         End Try
     End Sub
 
@@ -78,7 +78,7 @@ Class Session
     Function Fill(b As Byte()) As Boolean
         Dim n = 0
         While n < b.Length
-            Dim r = S.Read(b, n, b.Length - n)
+            Dim r = Net.Read(b, n, b.Length - n)
             If r <= 0 Then Return False
             n += r
         End While
@@ -86,42 +86,42 @@ Class Session
     End Function
 
     Sub Flush()
-        Dim data = O.ToArray(), pos = 0, id = 1
+        Dim data = Reply.ToArray(), pos = 0, id = 1
         Do
             Dim n = Math.Min(PacketSize - 8, data.Length - pos)
             Dim pk(n + 7) As Byte
             pk(0) = 4 : pk(1) = If(pos + n >= data.Length, 1, 0) : pk(2) = (n + 8) >> 8 : pk(3) = (n + 8) And 255 : pk(6) = id And 255
             Array.Copy(data, pos, pk, 8, n)
-            S.Write(pk, 0, pk.Length)
+            Net.Write(pk, 0, pk.Length)
             pos += n : id += 1
         Loop While pos < data.Length
-        O.SetLength(0)
+        Reply.SetLength(0)
     End Sub
 
     ' ---- tokens ----
-    Shared Function U(s As String) As Byte()
+    Shared Function Utf16(s As String) As Byte()
         Return Encoding.Unicode.GetBytes(s)
     End Function
 
-    Sub B(ParamArray v As Integer())
-        For Each x In v : W.Write(CByte(x)) : Next
+    Sub WriteBytes(ParamArray v As Integer())
+        For Each x In v : Writer.Write(CByte(x)) : Next
     End Sub
 
     Sub Env(t As Integer, nv As Byte(), ov As Byte(), Optional div As Integer = 1)
-        B(&HE3) : W.Write(CShort(3 + nv.Length + ov.Length)) : B(t, nv.Length \ div) : W.Write(nv) : B(ov.Length \ div) : W.Write(ov)
+        WriteBytes(&HE3) : Writer.Write(CShort(3 + nv.Length + ov.Length)) : WriteBytes(t, nv.Length \ div) : Writer.Write(nv) : WriteBytes(ov.Length \ div) : Writer.Write(ov)
     End Sub
 
     Sub Done(tok As Integer, st As Integer, cmd As Integer, n As Long)
-        B(tok) : W.Write(CShort(st)) : W.Write(CShort(cmd)) : W.Write(n)
+        WriteBytes(tok) : Writer.Write(CShort(st)) : Writer.Write(CShort(cmd)) : Writer.Write(n)
     End Sub
 
     Sub Err(ex As Exception)
         Dim pe = TryCast(ex, PostgresException)
         Dim msg = If(pe IsNot Nothing, pe.MessageText, ex.Message)
         If msg.Length > 4000 Then msg = msg.Substring(0, 4000)
-        Dim mb = U(msg), sb = U("StandIn")
-        B(&HAA) : W.Write(CShort(15 + mb.Length + sb.Length)) : W.Write(50000) : B(1, 16)
-        W.Write(CShort(msg.Length)) : W.Write(mb) : B(sb.Length \ 2) : W.Write(sb) : B(0) : W.Write(0)
+        Dim mb = Utf16(msg), sb = Utf16("StandIn")
+        WriteBytes(&HAA) : Writer.Write(CShort(15 + mb.Length + sb.Length)) : Writer.Write(50000) : WriteBytes(1, 16)
+        Writer.Write(CShort(msg.Length)) : Writer.Write(mb) : WriteBytes(sb.Length \ 2) : Writer.Write(sb) : WriteBytes(0) : Writer.Write(0)
         Failed = True
     End Sub
 
@@ -130,12 +130,12 @@ Class Session
         Dim ps = BitConverter.ToInt32(m, 8)
         If ps >= 512 AndAlso ps <= 32767 Then PacketSize = ps
         Dim db = Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, 68), BitConverter.ToUInt16(m, 70) * 2)
-        Env(1, U(If(db = "", "master", db)), U("master"), 2)
+        Env(1, Utf16(If(db = "", "master", db)), Utf16("master"), 2)
         Env(7, Collation, None)
-        Env(4, U(CStr(PacketSize)), U(CStr(PacketSize)), 2)
-        Dim pn = U("SqlServerStandIn")
-        B(&HAD) : W.Write(CShort(10 + pn.Length)) : B(1, &H74, 0, 0, 4, pn.Length \ 2) : W.Write(pn) : B(15, 0, 7, &HD0)
-        If (m(27) And &H10) <> 0 Then B(&HAE, &HFF) ' empty FEATUREEXTACK
+        Env(4, Utf16(CStr(PacketSize)), Utf16(CStr(PacketSize)), 2)
+        Dim pn = Utf16("SqlServerStandIn")
+        WriteBytes(&HAD) : Writer.Write(CShort(10 + pn.Length)) : WriteBytes(1, &H74, 0, 0, 4, pn.Length \ 2) : Writer.Write(pn) : WriteBytes(15, 0, 7, &HD0)
+        If (m(27) And &H10) <> 0 Then WriteBytes(&HAE, &HFF) ' empty FEATUREEXTACK
         Done(&HFD, 0, 0, 0)
     End Sub
 
@@ -186,7 +186,7 @@ Class Session
             End While
             If Not name.EndsWith("sp_executesql", StringComparison.OrdinalIgnoreCase) Then Throw New Exception("Only sp_executesql is supported, not " & name)
         Catch ex As Exception
-            Err(ex) : B(&H79) : W.Write(0) : Done(&HFE, 2, 0, 0)
+            Err(ex) : WriteBytes(&H79) : Writer.Write(0) : Done(&HFE, 2, 0, 0)
             Return
         End Try
         Exec(CStr(ps(0).Value), ps.Skip(2).ToList(), True)
@@ -284,7 +284,7 @@ Class Session
         Finally
             If Conn Is Nothing AndAlso c IsNot Nothing Then c.Dispose()
         End Try
-        If rpc Then B(&H79) : W.Write(0) : Done(&HFE, If(Failed, 2, 0), 0, 0)
+        If rpc Then WriteBytes(&H79) : Writer.Write(0) : Done(&HFE, If(Failed, 2, 0), 0, 0)
     End Sub
 
     Sub Rows(r As NpgsqlDataReader, tok As Integer)
@@ -294,59 +294,59 @@ Class Session
             r.GetValues(v)
             rows.Add(v)
         End While
-        B(&H81) : W.Write(CShort(n))
+        WriteBytes(&H81) : Writer.Write(CShort(n))
         For i = 0 To n - 1
             Dim ft = r.GetFieldType(i)
             tc(i) = If(ft Is GetType(DateOnly), TypeCode.DateTime, Type.GetTypeCode(ft))
-            W.Write(0) : W.Write(CShort(1)) ' user type, nullable
+            Writer.Write(0) : Writer.Write(CShort(1)) ' user type, nullable
             Select Case tc(i)
-                Case TypeCode.Int16, TypeCode.Int32, TypeCode.Byte, TypeCode.SByte : tc(i) = TypeCode.Int32 : B(&H26, 4)
-                Case TypeCode.Int64 : B(&H26, 8)
+                Case TypeCode.Int16, TypeCode.Int32, TypeCode.Byte, TypeCode.SByte : tc(i) = TypeCode.Int32 : WriteBytes(&H26, 4)
+                Case TypeCode.Int64 : WriteBytes(&H26, 8)
                 Case TypeCode.Decimal
                     For Each v In rows
                         If Not IsDBNull(v(i)) Then sc(i) = Math.Max(sc(i), (Decimal.GetBits(v(i))(3) >> 16) And 255)
                     Next
-                    B(&H6A, 17, 38, sc(i))
-                Case TypeCode.Single : B(&H6D, 4)
-                Case TypeCode.Double : B(&H6D, 8)
-                Case TypeCode.Boolean : B(&H68, 1)
-                Case TypeCode.DateTime : B(&H6F, 8)
-                Case Else : tc(i) = TypeCode.String : B(&HE7, &HFF, &HFF) : W.Write(Collation) ' NVARCHAR(MAX)
+                    WriteBytes(&H6A, 17, 38, sc(i))
+                Case TypeCode.Single : WriteBytes(&H6D, 4)
+                Case TypeCode.Double : WriteBytes(&H6D, 8)
+                Case TypeCode.Boolean : WriteBytes(&H68, 1)
+                Case TypeCode.DateTime : WriteBytes(&H6F, 8)
+                Case Else : tc(i) = TypeCode.String : WriteBytes(&HE7, &HFF, &HFF) : Writer.Write(Collation) ' NVARCHAR(MAX)
             End Select
-            Dim nm = U(r.GetName(i))
-            B(nm.Length \ 2) : W.Write(nm)
+            Dim nm = Utf16(r.GetName(i))
+            WriteBytes(nm.Length \ 2) : Writer.Write(nm)
         Next
         For Each v In rows
-            B(&HD1)
+            WriteBytes(&HD1)
             For i = 0 To n - 1
                 Dim x = v(i)
                 If tc(i) = TypeCode.String Then ' PLP
-                    If IsDBNull(x) Then W.Write(-1L) : Continue For
+                    If IsDBNull(x) Then Writer.Write(-1L) : Continue For
                     If TypeOf x Is TimeOnly Then x = CType(x, TimeOnly).ToTimeSpan()
-                    Dim s = U(If(TypeOf x Is String, x, Convert.ToString(x, CultureInfo.InvariantCulture)))
-                    W.Write(CLng(s.Length))
-                    If s.Length > 0 Then W.Write(s.Length) : W.Write(s)
-                    W.Write(0)
+                    Dim s = Utf16(If(TypeOf x Is String, x, Convert.ToString(x, CultureInfo.InvariantCulture)))
+                    Writer.Write(CLng(s.Length))
+                    If s.Length > 0 Then Writer.Write(s.Length) : Writer.Write(s)
+                    Writer.Write(0)
                     Continue For
                 End If
-                If IsDBNull(x) Then B(0) : Continue For
+                If IsDBNull(x) Then WriteBytes(0) : Continue For
                 Select Case tc(i)
-                    Case TypeCode.Int32 : B(4) : W.Write(CInt(x))
-                    Case TypeCode.Int64 : B(8) : W.Write(CLng(x))
-                    Case TypeCode.Single : B(4) : W.Write(CSng(x))
-                    Case TypeCode.Double : B(8) : W.Write(CDbl(x))
-                    Case TypeCode.Boolean : B(1, If(x, 1, 0))
+                    Case TypeCode.Int32 : WriteBytes(4) : Writer.Write(CInt(x))
+                    Case TypeCode.Int64 : WriteBytes(8) : Writer.Write(CLng(x))
+                    Case TypeCode.Single : WriteBytes(4) : Writer.Write(CSng(x))
+                    Case TypeCode.Double : WriteBytes(8) : Writer.Write(CDbl(x))
+                    Case TypeCode.Boolean : WriteBytes(1, If(x, 1, 0))
                     Case TypeCode.Decimal
                         Dim d As Decimal = x, mag(15) As Byte
                         Dim bi = BigInteger.Parse(Math.Abs(d).ToString("F" & sc(i), CultureInfo.InvariantCulture).Replace(".", "")).ToByteArray()
                         Array.Copy(bi, mag, Math.Min(16, bi.Length))
-                        B(17, If(d < 0, 0, 1)) : W.Write(mag)
+                        WriteBytes(17, If(d < 0, 0, 1)) : Writer.Write(mag)
                     Case TypeCode.DateTime ' SQL datetime: days since 1900-01-01, 1/300 s ticks
                         Dim t As DateTime = If(TypeOf x Is DateOnly, CType(x, DateOnly).ToDateTime(TimeOnly.MinValue), x)
                         If t.Kind = DateTimeKind.Utc Then t = t.ToLocalTime()
                         Dim days = (t.Date - New DateTime(1900, 1, 1)).Days, tk = CLng(Math.Round(t.TimeOfDay.Ticks * 3 / 100000.0))
                         If tk >= 25920000 Then days += 1 : tk = 0
-                        B(8) : W.Write(days) : W.Write(CInt(tk))
+                        WriteBytes(8) : Writer.Write(days) : Writer.Write(CInt(tk))
                 End Select
             Next
         Next
